@@ -253,20 +253,20 @@ Public NotInheritable Class CommonUtility
     End Function
     Public Shared Function IsAck(data As Byte()) As Boolean
         If data Is Nothing OrElse data.Length <= 0 Then Return False
-        Return data(0) = Asc(vbAck)
+        Return data(0) = CommonDefine.ACK
     End Function
     Public Shared Function IsNak(data As Byte()) As Boolean
         If data Is Nothing OrElse data.Length <= 0 Then Return False
-        Return data(0) = Asc(vbNak)
+        Return data(0) = CommonDefine.NAK
     End Function
     Public Shared Function HasEtx(data As Byte()) As Boolean
         If data Is Nothing OrElse data.Length <= 0 Then Return False
-        Return data.Last() = Asc(vbEtx)
+        Return data.Last() = CommonDefine.ETX
     End Function
     <Obsolete>
     Public Shared Function IsData(data As Byte()) As Boolean
         If data Is Nothing OrElse data.Length < 2 Then Return False
-        Return data(0) = Asc(vbStx) AndAlso data.Last = Asc(vbEtx)
+        Return data(0) = CommonDefine.STX AndAlso data.Last = CommonDefine.ETX
     End Function
     Public Shared Function DropCtrlCode(data As Byte()) As String
         ' Expects a full STX...ETX frame of at least two bytes. The first and last bytes are
@@ -278,11 +278,11 @@ Public NotInheritable Class CommonUtility
         Dim bodyBuff As Byte() = CommonUtility.SysEncoding.GetBytes(body)
         ' The frame is the body plus two bytes. For "AB" that is 4 bytes: STX, 'A', 'B', ETX.
         Dim buff As Byte() = New Byte(0 To 1 + bodyLen + 1 - 1) {}
-        buff(0) = Asc(vbStx)
+        buff(0) = CommonDefine.STX
         For i = 0 To bodyLen - 1
             buff(i + 1) = bodyBuff(i)
         Next
-        buff(bodyLen + 1) = Asc(vbEtx)
+        buff(bodyLen + 1) = CommonDefine.ETX
         Return buff
     End Function
 
@@ -298,16 +298,16 @@ Public NotInheritable Class CommonUtility
         Dim firstByte As Boolean = True
         For i = 0 To buffLen - 1
             Dim b As Byte = buff(i)
-            If b = Asc(vbAck) Then
+            If b = CommonDefine.ACK Then
                 showText = "[ACK]"
                 showAsCode = True
-            ElseIf b = Asc(vbNak) Then
+            ElseIf b = CommonDefine.NAK Then
                 showText = "[NAK]"
                 showAsCode = True
-            ElseIf b = Asc(vbStx) Then
+            ElseIf b = CommonDefine.STX Then
                 showText = "[STX]"
                 showAsCode = True
-            ElseIf b = Asc(vbEtx) Then
+            ElseIf b = CommonDefine.ETX Then
                 showText = "[ETX]"
                 showAsCode = True
             ElseIf b < &H20 OrElse b > &H7E Then

@@ -105,7 +105,7 @@ Public Class DeviceSearch
                 Dim dlg As New MessageForm(MessageFormType.ConfirmMessage, "このデバイスは計測機器ではないかもしれません。" & vbCrLf & "登録を続けますか？")
                 dlg.ShowDialog()
                 Me.KeyPreview = True
-                If dlg.DialogUserResponse = DialogUserResponse.No Then
+                If dlg.DialogUserResponse = DialogUserResponse.Cancel Then
                     Return
                 End If
             End If

@@ -971,6 +971,15 @@ Public Class MainWin
         Process.Start(psi)
     End Sub
 
+    Private Sub btnShowLog_Click(sender As Object, e As EventArgs) Handles btnShowLog.Click
+        Dim psi As New ProcessStartInfo
+        psi.FileName = ("notepad.exe")
+        psi.Arguments = New LogContext().ContextFilename
+        psi.CreateNoWindow = True
+        psi.WindowStyle = ProcessWindowStyle.Normal
+        Process.Start(psi)
+    End Sub
+
     Private Sub btnQuit_Click(sender As Object, e As EventArgs) Handles btnQuit.Click
         Application.Exit()
     End Sub

@@ -63,7 +63,7 @@ Public Class MessageForm
         If e.KeyCode = Keys.Escape Then
             logger.Debug("MessageForm_KeyUp")
             Select Case Me.MessageType
-                Case MessageFormType.InfoMessage
+                Case MessageFormType.ErrorMessage
                     If Me.btnConfirm.Enabled Then
                         e.Handled = True
                         ' The handler is called directly so Escape takes the same path as a click.
@@ -88,7 +88,7 @@ Public Class MessageForm
                 Me.btnOk.Visible = True
                 Me.btnCancel.Visible = True
                 Me.btnConfirm.Visible = False
-            Case MessageFormType.InfoMessage
+            Case MessageFormType.ErrorMessage
                 Me.btnOk.Visible = False
                 Me.btnCancel.Visible = False
                 Me.btnConfirm.Visible = True

@@ -7,6 +7,14 @@ Imports System.ComponentModel
 Public Class PDataGrid
     Inherits SourceGrid.DataGrid
 
+    Public Sub New()
+        ' Clicks on the cells reach OnRowClick and OnRowDoubleClick through the grid's controller.
+        Dim rowEvents As New SourceGrid.Cells.Controllers.CustomEvents()
+        AddHandler rowEvents.Click, AddressOf OnRowClick
+        AddHandler rowEvents.DoubleClick, AddressOf OnRowDoubleClick
+        Me.Controller.AddController(rowEvents)
+    End Sub
+
     Protected ReadOnly Property SelectionBase() As SourceGrid.Selection.SelectionBase
         Get
             Return Me.Selection

@@ -943,7 +943,7 @@ Public Class TaskController
                 state.TargetForm.Invoke(state.TaskProgressEventHandler, Me, param)
             End If
 
-            If com.ResponseStatus = CommonDefine.ASCII_ACK Then
+            If com.ResponseStatus = CommonDefine.ACK Then
                 logger.DebugFormat("シリアル通信(HR0応答：ACK)")
                 ' The record count is the three characters at positions 5 to 7 of the raw HR0
                 ' response. A shorter response makes Substring throw, and the Catch below
@@ -1172,7 +1172,7 @@ Public Class TaskController
                 state.TargetForm.Invoke(state.TaskProgressEventHandler, Me, param)
             End If
 
-            If com.ResponseStatus = CommonDefine.ASCII_ACK Then
+            If com.ResponseStatus = CommonDefine.ACK Then
                 logger.DebugFormat("シリアル通信(RR0応答：ACK)")
                 Dim RRCount As String = com.ResponseData.Substring(5, 3)
                 If IsNumeric(RRCount) AndAlso CInt(RRCount) > 0 Then
