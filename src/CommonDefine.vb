@@ -115,7 +115,8 @@ Public MustInherit Class BaseContext
                 fs = New FileStream(_ContextFilename, FileMode.Create, FileAccess.ReadWrite, FileShare.Read)
             End If
             sw = New StreamWriter(fs, CommonUtility.SysEncoding)
-            sw.Write(content)
+            ' The files are CRLF, as ShareRead splits them, whatever Environment.NewLine is.
+            sw.Write(Replace(Replace(content, vbCrLf, vbLf), vbLf, vbCrLf))
 
             rwLock.ReleaseWriterLock()
 
