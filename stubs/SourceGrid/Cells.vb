@@ -161,40 +161,16 @@ End Namespace
 
 Namespace DevAge.ComponentModel
     ''' <summary>
-    ''' A DataView as the data source of a grid; the Allow flags are the view's own.
+    ''' A DataView as the data source of a grid, with whether the grid may add, edit and delete its rows.
     ''' </summary>
     Public Class BoundDataView
         Public ReadOnly Property DataView As System.Data.DataView
+        Public Property AllowNew As Boolean = True
+        Public Property AllowEdit As Boolean = True
+        Public Property AllowDelete As Boolean = True
 
         Public Sub New(view As System.Data.DataView)
             DataView = view
         End Sub
-
-        Public Property AllowNew As Boolean
-            Get
-                Return DataView.AllowNew
-            End Get
-            Set(value As Boolean)
-                DataView.AllowNew = value
-            End Set
-        End Property
-
-        Public Property AllowEdit As Boolean
-            Get
-                Return DataView.AllowEdit
-            End Get
-            Set(value As Boolean)
-                DataView.AllowEdit = value
-            End Set
-        End Property
-
-        Public Property AllowDelete As Boolean
-            Get
-                Return DataView.AllowDelete
-            End Get
-            Set(value As Boolean)
-                DataView.AllowDelete = value
-            End Set
-        End Property
     End Class
 End Namespace
