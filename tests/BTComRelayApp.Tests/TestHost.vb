@@ -1,0 +1,136 @@
+Imports System.IO
+Imports System.Reflection
+Imports System.Text
+
+<Assembly: CollectionBehavior(DisableTestParallelization:=True)>
+
+''' <summary>
+''' Points the program's settings at this machine for the tests (data folder, waits, update URL, the
+''' Bluetooth stand-in's state file) and drives its windows as a user would.
+''' </summary>
+Public Module TestHost
+    Public ReadOnly DataPath As String = Path.Combine(Path.GetTempPath(), "btcomrelay-tests", "data")
+    Public ReadOnly WorkPath As String = Path.Combine(Path.GetTempPath(), "btcomrelay-tests", "work")
+    Public ReadOnly RadioFile As String = Path.Combine(WorkPath, "bluetooth.txt")
+    Private ReadOnly SysEncoding As Encoding = Encoding.GetEncoding("shift_jis")
+
+    ''' <summary>
+    ''' Empties the data and work folders and sets the program's settings; a test calls it first.
+    ''' </summary>
+    Public Sub Reset(Optional updateUrl As String = Nothing)
+        For Each folder In {DataPath, WorkPath}
+            If Directory.Exists(folder) Then Directory.Delete(folder, True)
+            Directory.CreateDirectory(folder)
+        Next
+        Environment.SetEnvironmentVariable("BLUETOOTH_STANDIN", RadioFile)
+        Threading.ThreadPool.SetMinThreads(32, 32)
+        SetSetting("_ApplicationDataPath", DataPath)
+        SetSetting("_UpdateCheckFileUrl", If(updateUrl, New Uri(Path.Combine(WorkPath, "none.xml")).AbsoluteUri))
+        For Each wait In {"_WaitTimeWhenBDIRefresh", "_WaitTimeWhenCOMPortSearchLoop", "_WaitTimeTaskQueueLoop", "_WaitTimeBeforeServiceStateRequest"}
+            SetSetting(wait, 10)
+        Next
+        SetSetting("_WaitCountWhenCOMPortSearchLoop", 3)
+    End Sub
+
+    Private Sub SetSetting(field As String, value As Object)
+        GetType(BTComRelayApp.CommonDefine).GetField(field, BindingFlags.NonPublic Or BindingFlags.Static).SetValue(Nothing, value)
+    End Sub
+
+    ''' <summary>
+    ''' Devices in range of the Bluetooth stand-in: address,name,pin,paired,comport.
+    ''' </summary>
+    Public Sub Radio(ParamArray devices() As String)
+        File.WriteAllLines(RadioFile, devices)
+    End Sub
+
+    Public Function RadioState() As String
+        Return File.ReadAllText(RadioFile)
+    End Function
+
+    Public Sub WriteData(name As String, ParamArray lines() As String)
+        File.WriteAllText(Path.Combine(DataPath, name), String.Join(vbCrLf, lines) & vbCrLf, SysEncoding)
+    End Sub
+
+    Public Function ReadData(name As String) As String
+        Dim file As String = Path.Combine(DataPath, name)
+        Return If(IO.File.Exists(file), IO.File.ReadAllText(file, SysEncoding), "")
+    End Function
+
+    ''' <summary>
+    ''' Processes this thread's window messages until done holds.
+    ''' </summary>
+    Public Sub Pump(done As Func(Of Boolean), Optional seconds As Integer = 30)
+        Dim limit As Date = Now.AddSeconds(seconds)
+        ' A message the test did not expect would hold the window in its own loop: close it in time.
+        Dim watchdog As New Timer With {.Interval = seconds * 1000}
+        AddHandler watchdog.Tick, Sub() Application.OpenForms.OfType(Of BTComRelayApp.MessageForm)().ToList().ForEach(Sub(f) f.Close())
+        watchdog.Start()
+        Do Until done()
+            If Now > limit Then Throw New TimeoutException("The window did not get there in time.")
+            Application.DoEvents()
+            Threading.Thread.Sleep(10)
+        Loop
+        watchdog.Dispose()
+    End Sub
+
+    Public Sub Pump(milliseconds As Integer)
+        Dim limit As Date = Now.AddMilliseconds(milliseconds)
+        Pump(Function() Now > limit)
+    End Sub
+
+    ''' <summary>
+    ''' Hands each visible window of type T, once it is open, to act until act returns True. A timer of
+    ''' this thread does it, so it also reaches a window that the program shows as a modal dialog.
+    ''' </summary>
+    Public Sub OnWindow(Of T As Form)(act As Func(Of T, Boolean))
+        Dim timer As New Timer With {.Interval = 50}
+        AddHandler timer.Tick, Sub()
+                                   timer.Stop()
+                                   Dim window As T = Application.OpenForms.OfType(Of T)().FirstOrDefault(Function(f) f.Visible)
+                                   If window IsNot Nothing AndAlso act(window) Then timer.Dispose() Else timer.Start()
+                               End Sub
+        timer.Start()
+    End Sub
+
+    Public Function Find(Of T As Control)(parent As Control, name As String) As T
+        Return CType(parent.Controls.Find(name, True)(0), T)
+    End Function
+
+    Public Sub Click(parent As Control, name As String)
+        Find(Of Button)(parent, name).PerformClick()
+    End Sub
+
+    ''' <summary>
+    ''' Answers the next message window with OK (or Cancel) and keeps its text.
+    ''' </summary>
+    Public Function Answer(Optional proceed As Boolean = True) As StringBuilder
+        Dim message As New StringBuilder
+        OnWindow(Of BTComRelayApp.MessageForm)(Function(f)
+                                                   message.Append(Find(Of Label)(f, "lblMessage").Text)
+                                                   Click(f, If(Not proceed, "btnCancel", If(f.MessageType = BTComRelayApp.MessageFormType.ConfirmMessage, "btnOk", "btnConfirm")))
+                                                   Return True
+                                               End Function)
+        Return message
+    End Function
+
+    Public Function Cells(grid As SourceGrid.DataGrid) As DataGridView
+        Return grid.Controls.OfType(Of DataGridView)().First()
+    End Function
+
+    ''' <summary>
+    ''' The text of a cell, row 1 the first data row, as the grid shows it.
+    ''' </summary>
+    Public Function CellText(grid As SourceGrid.DataGrid, row As Integer, column As Integer) As String
+        Return New SourceGrid.CellContext(grid, New SourceGrid.Position(row, column)).DisplayText
+    End Function
+
+    Public Function Member(target As Object, name As String) As Object
+        Dim flags As BindingFlags = BindingFlags.NonPublic Or BindingFlags.Public Or BindingFlags.Instance
+        Dim field As FieldInfo = target.GetType().GetField(name, flags)
+        Return If(field IsNot Nothing, field.GetValue(target), target.GetType().GetProperty(name, flags).GetValue(target))
+    End Function
+
+    Public Sub CallMember(target As Object, name As String, ParamArray args() As Object)
+        target.GetType().GetMethod(name, BindingFlags.NonPublic Or BindingFlags.Public Or BindingFlags.Instance).Invoke(target, args)
+    End Sub
+End Module
