@@ -153,4 +153,125 @@ Public Class StandardWindowTests
             Assert.Equal("デバイスを選択してください。", message.ToString())
         Next
     End Sub
+
+    Private ReadOnly Property DataGrid As PDataGrid
+        Get
+            Return Find(Of PDataGrid)(Window, "gridData")
+        End Get
+    End Property
+
+    Private Function GridRows(grid As PDataGrid) As String()
+        Return Enumerable.Range(1, Cells(grid).RowCount).Select(Function(r) String.Join(",", Enumerable.Range(0, Cells(grid).ColumnCount).Select(Function(c) CellText(grid, r, c)))).ToArray()
+    End Function
+
+    Private Function Download(button As String) As String
+        Start()
+        Cells(DeviceGrid).Rows(0).Selected = True
+        Dim message As Text.StringBuilder = Answer()
+        Click(Window, button)
+        Pump(Function() message.Length > 0)
+        WaitIdle()
+        Return message.ToString()
+    End Function
+
+    <Fact>
+    Public Sub J5_ScheduledDownloadRunsUpToTheSerialPortAndReportsTheDeviceError()
+        Assert.StartsWith("デバイス通信中にエラーが発生しました。", Download("btnDownload"))
+        Assert.Equal(0, Cells(DataGrid).RowCount)
+    End Sub
+
+    <Fact>
+    Public Sub J6_ResidualUrineDownloadRunsUpToTheSerialPortAndReportsTheDeviceError()
+        Assert.StartsWith("デバイス通信中にエラーが発生しました。", Download("btnDownload2"))
+    End Sub
+
+    ''' <summary>
+    ''' What the scheduled download hands the window after the serial exchange: the HR0 answer, then
+    ''' each HR1 block of a 3-digit count at 10 and 21-character records from 13.
+    ''' </summary>
+    Private Sub ShowScheduledData()
+        Start()
+        Cells(DeviceGrid).Rows(0).Selected = True
+        Dim controller As TaskController = Member(Window, "TaskCtrl")
+        controller.HRResult.AddRange({"[ACK] HR0002", "HR1000xxxx002" & "261201080000045100000" & "261201080300120020000"})
+        CallMember(Window, "HRCommDevice_Completed", Nothing, Nothing)
+    End Sub
+
+    <Fact>
+    Public Sub J7_SaveWritesTheShownDataAsCsvWithEmptyMinutesAndStampsTheDevice()
+        ShowScheduledData()
+        Assert.Equal({"26/12/01 08:00:00,45,1,", "26/12/01 08:03:00,120,,2"}, GridRows(DataGrid))
+        Dim csv As String = IO.Path.Combine(WorkPath, "hr.csv")
+        SaveAs(csv)
+        Dim message As Text.StringBuilder = Answer()
+        Click(Window, "btnCsvExport")
+
+        Assert.Equal("ファイルへの保存が完了しました。", message.ToString())
+        Assert.Equal({"時刻,測定値,排尿,尿意", "26/12/01 08:00:00,45,1,", "26/12/01 08:01:00", "26/12/01 08:02:00", "26/12/01 08:03:00,120,,2"},
+                     IO.File.ReadAllLines(csv, Text.Encoding.GetEncoding("shift_jis")))
+        Assert.NotEqual("", CellText(DeviceGrid, 1, 2))
+        Assert.Contains("<exec_date>", DeviceInfoXml())
+        Assert.Equal(0, Cells(DataGrid).RowCount)
+    End Sub
+
+    <Fact>
+    Public Sub ResidualUrineDataShowsItsIdAndSavesInItsOwnLayout()
+        Start()
+        Cells(DeviceGrid).Rows(0).Selected = True
+        Dim controller As TaskController = Member(Window, "TaskCtrl")
+        ' A 3-digit count at 8 and 19-character records from 11: time, 4-digit ID, value.
+        controller.RRResult.AddRange({"[ACK] RR0002", "RR100xxx002" & "2612010800000012045" & "2612010900000013120"})
+        CallMember(Window, "RRCommDevice_Completed", Nothing, Nothing)
+        Assert.Equal({"26/12/01 08:00:00,45,0012", "26/12/01 09:00:00,120,0013"}, GridRows(DataGrid))
+        Assert.Equal("ID", CellText(DataGrid, 0, 2))
+
+        Dim csv As String = IO.Path.Combine(WorkPath, "rr.csv")
+        SaveAs(csv)
+        Answer()
+        Click(Window, "btnCsvExport")
+        Assert.Equal({"時刻,測定値,ID", "26/12/01 08:00:00,45,0012", "26/12/01 09:00:00,120,0013"}, IO.File.ReadAllLines(csv, Text.Encoding.GetEncoding("shift_jis")))
+    End Sub
+
+    <Fact>
+    Public Sub J8_ClearEmptiesTheDataAndFreesTheDeviceList()
+        ShowScheduledData()
+        Assert.False(Find(Of Button)(Window, "btnAddDevice").Enabled)
+        Click(Window, "btnClearData")
+        Assert.Equal(0, Cells(DataGrid).RowCount)
+        Assert.True(Find(Of Button)(Window, "btnAddDevice").Enabled)
+        Assert.False(Find(Of Button)(Window, "btnCsvExport").Enabled)
+    End Sub
+
+    <Fact>
+    Public Sub J9_QuitAsksFirstOnlyWhileTheWindowIsBusy()
+        Start()
+        CallMember(Window, "set_ScreenStatus", MainWinEUScreenStatus.DeviceDownloading)
+        Dim asked As Text.StringBuilder = Answer(proceed:=False)
+        Click(Window, "btnQuit")
+        Assert.StartsWith("デバイス処理中です。", asked.ToString())
+        Assert.True(Window.Visible)
+
+        CallMember(Window, "set_ScreenStatus", MainWinEUScreenStatus.DeviceSelect)
+        Click(Window, "btnQuit")
+        Assert.True(Window.IsDisposed OrElse Not Window.Visible)
+    End Sub
+
+    <Fact>
+    Public Sub J10_ANewerVersionOnTheUpdateServerOpensTheUpdateDialogAfterStart()
+        Dim xml As String = IO.Path.Combine(WorkPath, "update.xml")
+        IO.File.WriteAllText(xml, "<item><version>9.9.9.9</version><url>http://127.0.0.1:1/BTComRelayApp.exe.config</url>" &
+                             "<changelog>" & New Uri(xml).AbsoluteUri & "</changelog></item>")
+        SetSetting("_UpdateCheckFileUrl", New Uri(xml).AbsoluteUri)
+        Using updating As New MainWinEU()
+            Dim shown As Boolean = False
+            OnWindow(Of UpdateCheck)(Function(f)
+                                         shown = True
+                                         Click(f, "btnCancel")
+                                         Return True
+                                     End Function)
+            updating.Show()
+            Pump(Function() shown)
+            Pump(Function() Not Application.OpenForms.OfType(Of UpdateCheck)().Any())
+        End Using
+    End Sub
 End Class

@@ -32,7 +32,7 @@ Public Module TestHost
         SetSetting("_WaitCountWhenCOMPortSearchLoop", 3)
     End Sub
 
-    Private Sub SetSetting(field As String, value As Object)
+    Public Sub SetSetting(field As String, value As Object)
         GetType(BTComRelayApp.CommonDefine).GetField(field, BindingFlags.NonPublic Or BindingFlags.Static).SetValue(Nothing, value)
     End Sub
 
@@ -86,8 +86,8 @@ Public Module TestHost
         Dim timer As New Timer With {.Interval = 50}
         AddHandler timer.Tick, Sub()
                                    timer.Stop()
-                                   Dim window As T = Application.OpenForms.OfType(Of T)().FirstOrDefault(Function(f) f.Visible)
-                                   If window IsNot Nothing AndAlso act(window) Then timer.Dispose() Else timer.Start()
+                                   Dim windows As List(Of T) = Application.OpenForms.OfType(Of T)().Where(Function(f) f.Visible).ToList()
+                                   If windows.Any(Function(f) act(f)) Then timer.Dispose() Else timer.Start()
                                End Sub
         timer.Start()
     End Sub
@@ -112,6 +112,20 @@ Public Module TestHost
                                                End Function)
         Return message
     End Function
+
+    ''' <summary>
+    ''' Answers the next file dialog with this file name, as typed and confirmed with Save.
+    ''' </summary>
+    Public Sub SaveAs(file As String)
+        OnWindow(Of Form)(Function(f)
+                              If f.GetType().Name <> "DialogForm" Then Return False
+                              Dim dialog As Object = Member(f, "owner")
+                              Dim fields As Type = GetType(FileDialog)
+                              CType(fields.GetField("fileNameComboBox", BindingFlags.NonPublic Or BindingFlags.Instance).GetValue(dialog), ComboBox).Text = file
+                              CType(fields.GetField("openSaveButton", BindingFlags.NonPublic Or BindingFlags.Instance).GetValue(dialog), Button).PerformClick()
+                              Return True
+                          End Function)
+    End Sub
 
     Public Function Cells(grid As SourceGrid.DataGrid) As DataGridView
         Return grid.Controls.OfType(Of DataGridView)().First()
