@@ -13,11 +13,14 @@ Public Module TestHost
     Public ReadOnly WorkPath As String = Path.Combine(Path.GetTempPath(), "btcomrelay-tests", "work")
     Public ReadOnly RadioFile As String = Path.Combine(WorkPath, "bluetooth.txt")
     Private ReadOnly SysEncoding As Encoding = Encoding.GetEncoding("shift_jis")
+    Private ReadOnly Timers As New List(Of Timer)
 
     ''' <summary>
     ''' Empties the data and work folders and sets the program's settings; a test calls it first.
     ''' </summary>
     Public Sub Reset(Optional updateUrl As String = Nothing)
+        Timers.ForEach(Sub(t) t.Dispose())
+        Timers.Clear()
         For Each folder In {DataPath, WorkPath}
             If Directory.Exists(folder) Then Directory.Delete(folder, True)
             Directory.CreateDirectory(folder)
@@ -79,15 +82,18 @@ Public Module TestHost
     End Sub
 
     ''' <summary>
-    ''' Hands each visible window of type T, once it is open, to act until act returns True. A timer of
-    ''' this thread does it, so it also reaches a window that the program shows as a modal dialog.
+    ''' Hands each visible window of type T of this thread to act until act returns True. A timer of this
+    ''' thread does it, so it also reaches a window that the program shows as a modal dialog; a window
+    ''' gets to act from the tick after the one that first saw it, when its Load has run.
     ''' </summary>
     Public Sub OnWindow(Of T As Form)(act As Func(Of T, Boolean))
         Dim timer As New Timer With {.Interval = 50}
+        Dim seen As New HashSet(Of T)
+        Timers.Add(timer)
         AddHandler timer.Tick, Sub()
                                    timer.Stop()
-                                   Dim windows As List(Of T) = Application.OpenForms.OfType(Of T)().Where(Function(f) f.Visible).ToList()
-                                   If windows.Any(Function(f) act(f)) Then timer.Dispose() Else timer.Start()
+                                   Dim windows As List(Of T) = Application.OpenForms.OfType(Of T)().Where(Function(f) f.Visible AndAlso Not f.InvokeRequired).ToList()
+                                   If windows.Where(Function(f) Not seen.Add(f)).Any(Function(f) act(f)) Then timer.Dispose() Else timer.Start()
                                End Sub
         timer.Start()
     End Sub
@@ -126,6 +132,20 @@ Public Module TestHost
                               Return True
                           End Function)
     End Sub
+
+    ''' <summary>
+    ''' Answers the next MsgBox with the button of that result and keeps its text.
+    ''' </summary>
+    Public Function AnswerMsgBox(result As DialogResult) As StringBuilder
+        Dim message As New StringBuilder
+        OnWindow(Of Form)(Function(f)
+                              If f.GetType().Name <> "MessageBoxForm" Then Return False
+                              message.Append(Member(f, "msgbox_text"))
+                              CType(Member(f, "buttons"), Button()).First(Function(b) b IsNot Nothing AndAlso b.Text = result.ToString()).PerformClick()
+                              Return True
+                          End Function)
+        Return message
+    End Function
 
     Public Function Cells(grid As SourceGrid.DataGrid) As DataGridView
         Return grid.Controls.OfType(Of DataGridView)().First()
