@@ -33,4 +33,51 @@ Public Class StartTests
         Assert.Equal(0, Main("-V1"))
         Assert.True(opened)
     End Sub
+
+    ''' <summary>
+    ''' Runs a copy of the program with -update in its own process, its settings pointed at this machine,
+    ''' until its log shows how far it got; Application.Restart would start this test host again.
+    ''' </summary>
+    Private Function RunUpdateMode(version As String, until As String) As String
+        Dim xml As String = Path.Combine(WorkPath, "update.xml")
+        File.WriteAllText(xml, "<item><version>" & version & "</version><url>http://127.0.0.1:1/BTComRelayApp.exe.config</url>" &
+                          "<changelog>" & New Uri(xml).AbsoluteUri & "</changelog></item>")
+        Dim app As String = Path.Combine(WorkPath, "app")
+        Directory.CreateDirectory(app)
+        For Each file In Directory.GetFiles(AppDomain.CurrentDomain.BaseDirectory).Where(Function(f) f.EndsWith(".dll") OrElse f.EndsWith("BTComRelayApp.exe"))
+            IO.File.Copy(file, Path.Combine(app, Path.GetFileName(file)))
+        Next
+        Dim config As New Xml.XmlDocument()
+        config.Load(Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "BTComRelayApp.exe.config"))
+        config.SelectSingleNode("//add[@key='ApplicationDataPath']/@value").Value = DataPath
+        config.SelectSingleNode("//add[@key='UpdateCheckFileUrl']/@value").Value = New Uri(xml).AbsoluteUri
+        config.Save(Path.Combine(app, "BTComRelayApp.exe.config"))
+
+        Dim log As String = Path.Combine(app, "BTComRelayApp.log")
+        Using program As Process = Process.Start(New ProcessStartInfo("mono", "BTComRelayApp.exe -update") With {.WorkingDirectory = app, .UseShellExecute = False})
+            Try
+                Pump(Function() File.Exists(log) AndAlso ReadShared(log).Contains(until), 60)
+                Pump(2000)
+                Assert.False(program.HasExited)
+            Finally
+                program.Kill()
+            End Try
+        End Using
+        Return ReadShared(log)
+    End Function
+
+    Private Shared Function ReadShared(file As String) As String
+        Using reader As New StreamReader(New FileStream(file, FileMode.Open, FileAccess.Read, FileShare.ReadWrite))
+            Return reader.ReadToEnd()
+        End Using
+    End Function
+
+    <Fact>
+    Public Sub J18_UpdateModeOpensTheUpdateDialogOnANewerVersionAndTheStandardWindowOtherwise()
+        Dim newer As String = RunUpdateMode("9.9.9.9", "バージョン比較 XML:9.9.9.9")
+        Assert.DoesNotContain("MainWin_Load() start", newer)
+
+        Directory.Delete(Path.Combine(WorkPath, "app"), True)
+        Assert.Contains("MainWin_Load() start", RunUpdateMode(CommonUtility.AppVersion.ToString(), "MainWin_Load() end"))
+    End Sub
 End Class
