@@ -274,4 +274,20 @@ Public Class StandardWindowTests
             Pump(Function() Not Application.OpenForms.OfType(Of UpdateCheck)().Any())
         End Using
     End Sub
+
+    <Fact>
+    Public Sub J2_APairingThatFailsReportsTheRegistrationError()
+        Radio("001122334455,ABC12345,1234,1,COM3", "001122334466,ABC12346,0000,0,")
+        Start()
+        RegisterFromSearch("ABC12346", New List(Of String))
+        EnterNotes("", "")
+        Dim message As Text.StringBuilder = Answer()
+        Click(Window, "btnAddDevice")
+        Pump(Function() message.Length > 0)
+        WaitIdle()
+
+        Assert.Equal("デバイス登録中にエラーが発生しました。", message.ToString())
+        Assert.Contains("Error=107,", ReadData("device.txt"))
+        Assert.Equal(1, Cells(DeviceGrid).RowCount)
+    End Sub
 End Class
