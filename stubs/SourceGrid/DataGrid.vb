@@ -51,6 +51,15 @@ Namespace SourceGrid
             If e.Control IsNot View Then e.Control.BringToFront()
         End Sub
 
+        ''' <summary>
+        ''' The cells and the header show the grid's font.
+        ''' </summary>
+        Protected Overrides Sub OnFontChanged(e As EventArgs)
+            MyBase.OnFontChanged(e)
+            View.DefaultCellStyle.Font = Font
+            View.ColumnHeadersDefaultCellStyle.Font = Font
+        End Sub
+
         Public Property SelectionMode As GridSelectionMode
             Get
                 Return If(View.SelectionMode = DataGridViewSelectionMode.FullRowSelect, GridSelectionMode.Row, GridSelectionMode.Cell)
@@ -146,6 +155,8 @@ Namespace SourceGrid
 
     Public Class DataGridRows
         Private ReadOnly View As DataGridView
+        Private _RowHeight As Integer
+        Private _HeaderHeight As Integer
 
         Friend Sub New(view As DataGridView)
             Me.View = view
@@ -153,24 +164,34 @@ Namespace SourceGrid
 
         Public Property RowHeight As Integer
             Get
-                Return View.RowTemplate.Height
+                Return _RowHeight
             End Get
             Set(value As Integer)
-                View.RowTemplate.Height = value
+                _RowHeight = value
+                View.RowTemplate.Height = Fit(value, View.DefaultCellStyle.Font)
                 For Each row As DataGridViewRow In View.Rows
-                    row.Height = value
+                    row.Height = View.RowTemplate.Height
                 Next
             End Set
         End Property
 
         Public Property HeaderHeight As Integer
             Get
-                Return View.ColumnHeadersHeight
+                Return _HeaderHeight
             End Get
             Set(value As Integer)
-                View.ColumnHeadersHeight = value
+                _HeaderHeight = value
+                View.ColumnHeadersHeight = Fit(value, View.ColumnHeadersDefaultCellStyle.Font)
             End Set
         End Property
+
+        ''' <summary>
+        ''' A row is at least as high as a line of its font as drawn, with room for the cell borders: a
+        ''' DataGridView draws no text in a cell lower than that.
+        ''' </summary>
+        Private Function Fit(height As Integer, font As Font) As Integer
+            Return Math.Max(height, TextRenderer.MeasureText("名", If(font, View.Font)).Height) + 4
+        End Function
     End Class
 
     Public Class DataGridColumns
@@ -205,7 +226,7 @@ Namespace SourceGrid
         Public Sub AutoSizeColumn(index As Integer)
             Dim column As DataGridColumn = Items(index)
             Dim texts = Grid.View.Rows.Cast(Of DataGridViewRow)().Select(Function(r) Convert.ToString(r.Cells(index).FormattedValue)).Concat({column.Column.HeaderText})
-            Dim preferred As Integer = texts.Max(Function(t) TextRenderer.MeasureText(t, Grid.View.Font).Width) + 8
+            Dim preferred As Integer = texts.Max(Function(t) TextRenderer.MeasureText(t, Grid.Font).Width) + 8
             column.Width = Math.Max(column.MinimalWidth, Math.Min(column.MaximalWidth, preferred))
         End Sub
 

@@ -125,7 +125,8 @@ Public Class RelayWindowTests
         Assert.Equal("プログラムを終了してよろしいですか？", asked.ToString())
         Assert.False(Window.IsDisposed)
 
-        ' Neither notepad nor explorer is on this machine: both buttons fail alike.
+        ' Neither the test program, notepad nor explorer is on this machine: the buttons fail alike.
+        Assert.Throws(Of ComponentModel.Win32Exception)(Sub() Click(Window, "btnTestWin"))
         Assert.Throws(Of ComponentModel.Win32Exception)(Sub() Click(Window, "btnShowLog"))
         Assert.Throws(Of ComponentModel.Win32Exception)(Sub() Click(Window, "btnShowFolder"))
     End Sub
