@@ -258,10 +258,7 @@ Public Class StandardWindowTests
 
     <Fact>
     Public Sub J10_ANewerVersionOnTheUpdateServerOpensTheUpdateDialogAfterStart()
-        Dim xml As String = IO.Path.Combine(WorkPath, "update.xml")
-        IO.File.WriteAllText(xml, "<item><version>9.9.9.9</version><url>http://127.0.0.1:1/BTComRelayApp.exe.config</url>" &
-                             "<changelog>" & New Uri(xml).AbsoluteUri & "</changelog></item>")
-        SetSetting("_UpdateCheckFileUrl", New Uri(xml).AbsoluteUri)
+        SetSetting("_UpdateCheckFileUrl", UpdateXml("9.9.9.9"))
         Using updating As New MainWinEU()
             Dim shown As Boolean = False
             OnWindow(Of UpdateCheck)(Function(f)

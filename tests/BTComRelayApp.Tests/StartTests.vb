@@ -39,9 +39,7 @@ Public Class StartTests
     ''' until its log shows how far it got; Application.Restart would start this test host again.
     ''' </summary>
     Private Function RunUpdateMode(version As String, until As String) As String
-        Dim xml As String = Path.Combine(WorkPath, "update.xml")
-        File.WriteAllText(xml, "<item><version>" & version & "</version><url>http://127.0.0.1:1/BTComRelayApp.exe.config</url>" &
-                          "<changelog>" & New Uri(xml).AbsoluteUri & "</changelog></item>")
+        Dim url As String = UpdateXml(version)
         Dim app As String = Path.Combine(WorkPath, "app")
         Directory.CreateDirectory(app)
         For Each file In Directory.GetFiles(AppDomain.CurrentDomain.BaseDirectory).Where(Function(f) f.EndsWith(".dll") OrElse f.EndsWith("BTComRelayApp.exe"))
@@ -50,7 +48,7 @@ Public Class StartTests
         Dim config As New Xml.XmlDocument()
         config.Load(Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "BTComRelayApp.exe.config"))
         config.SelectSingleNode("//add[@key='ApplicationDataPath']/@value").Value = DataPath
-        config.SelectSingleNode("//add[@key='UpdateCheckFileUrl']/@value").Value = New Uri(xml).AbsoluteUri
+        config.SelectSingleNode("//add[@key='UpdateCheckFileUrl']/@value").Value = url
         config.Save(Path.Combine(app, "BTComRelayApp.exe.config"))
 
         Dim log As String = Path.Combine(app, "BTComRelayApp.log")

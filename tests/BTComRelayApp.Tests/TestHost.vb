@@ -50,6 +50,16 @@ Public Module TestHost
         Return File.ReadAllText(RadioFile)
     End Function
 
+    ''' <summary>
+    ''' Writes the update information of that version, its change log the file itself, and returns its URL.
+    ''' </summary>
+    Public Function UpdateXml(version As String) As String
+        Dim xml As String = Path.Combine(WorkPath, "update.xml")
+        File.WriteAllText(xml, "<item><version>" & version & "</version><url>http://127.0.0.1:1/BTComRelayApp.exe.config</url>" &
+                          "<changelog>" & New Uri(xml).AbsoluteUri & "</changelog></item>")
+        Return New Uri(xml).AbsoluteUri
+    End Function
+
     Public Sub WriteData(name As String, ParamArray lines() As String)
         File.WriteAllText(Path.Combine(DataPath, name), String.Join(vbCrLf, lines) & vbCrLf, SysEncoding)
     End Sub
