@@ -115,7 +115,7 @@ Public Class RelayWindowTests
     End Sub
 
     <Fact>
-    Public Sub J17_ClosingHidesToTheTrayProgramQuitAsksFirstAndTheButtonsAreHandled()
+    Public Sub J17_ClosingHidesToTheTrayProgramQuitAsksFirstAndTheButtonsStartTheirPrograms()
         Window.Close()
         Assert.False(Window.IsDisposed)
         Assert.StartsWith("終了する場合は", CType(Member(Window, "NotifyIcon1"), NotifyIcon).BalloonTipText)
@@ -125,9 +125,13 @@ Public Class RelayWindowTests
         Assert.Equal("プログラムを終了してよろしいですか？", asked.ToString())
         Assert.False(Window.IsDisposed)
 
-        ' Neither the test program, notepad nor explorer is on this machine: the buttons fail alike.
-        Assert.Throws(Of ComponentModel.Win32Exception)(Sub() Click(Window, "btnTestWin"))
-        Assert.Throws(Of ComponentModel.Win32Exception)(Sub() Click(Window, "btnShowLog"))
-        Assert.Throws(Of ComponentModel.Win32Exception)(Sub() Click(Window, "btnShowFolder"))
+        Assert.Equal({"notepad.exe " & IO.Path.Combine(DataPath, "log.txt")}, Started("notepad.exe", Sub() Click(Window, "btnShowLog")))
+        Assert.Equal({"explorer.exe " & DataPath}, Started("explorer.exe", Sub() Click(Window, "btnShowFolder")))
+        ' Mono runs the test program from the data folder, its working folder, so its stand-in goes there.
+        IO.File.Copy(IO.Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "BTComRelayAppTest.exe"), IO.Path.Combine(DataPath, "BTComRelayAppTest.exe"))
+        Assert.Equal({"BTComRelayAppTest.exe"}, Started("BTComRelayAppTest.exe", Sub()
+                                                                                     Click(Window, "btnTestWin")
+                                                                                     Click(Window, "btnTestWin")
+                                                                                 End Sub))
     End Sub
 End Class

@@ -273,6 +273,12 @@ Public Class StandardWindowTests
     End Sub
 
     <Fact>
+    Public Sub J19_AClickOnTheDeviceTitleOpensThePrinters()
+        Start()
+        Assert.Equal({"CONTROL.EXE printers"}, Started("CONTROL.EXE", Sub() CallMember(Find(Of Label)(Window, "lblTitleDevice"), "OnClick", EventArgs.Empty)))
+    End Sub
+
+    <Fact>
     Public Sub J2_APairingThatFailsReportsTheRegistrationError()
         Radio("001122334455,ABC12345,1234,1,COM3", "001122334466,ABC12346,0000,0,")
         Start()

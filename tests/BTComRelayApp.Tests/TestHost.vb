@@ -168,6 +168,39 @@ Public Module TestHost
         Return New SourceGrid.CellContext(grid, New SourceGrid.Position(row, column)).DisplayText
     End Function
 
+    ''' <summary>
+    ''' Runs act and returns the command lines, from the program's name on, of the processes of that program
+    ''' that still run a second after the first is seen, and ends them. Mono runs a stand-in of
+    ''' stubs/WindowsPrograms as `mono NAME ARGUMENTS`, and one it cannot open ends within that second.
+    ''' </summary>
+    Public Function Started(program As String, act As Action) As List(Of String)
+        act()
+        Pump(Function() Running(program).Any(), 10)
+        Pump(1000)
+        Dim found As Dictionary(Of Integer, String) = Running(program)
+        For Each id In found.Keys
+            Process.GetProcessById(id).Kill()
+        Next
+        Return found.Values.ToList()
+    End Function
+
+    Private Function Running(program As String) As Dictionary(Of Integer, String)
+        Dim found As New Dictionary(Of Integer, String)
+        For Each folder In Directory.GetDirectories("/proc")
+            Dim id As Integer
+            Dim words As String()
+            Try
+                If Not Integer.TryParse(Path.GetFileName(folder), id) Then Continue For
+                words = File.ReadAllText(Path.Combine(folder, "cmdline")).Split({vbNullChar}, StringSplitOptions.RemoveEmptyEntries)
+            Catch ex As IOException
+                Continue For
+            End Try
+            Dim at As Integer = Array.FindIndex(words, Function(w) Path.GetFileName(w) = program)
+            If at >= 0 Then found(id) = String.Join(" ", words.Skip(at))
+        Next
+        Return found
+    End Function
+
     Public Function Member(target As Object, name As String) As Object
         Dim flags As BindingFlags = BindingFlags.NonPublic Or BindingFlags.Public Or BindingFlags.Instance
         Dim field As FieldInfo = target.GetType().GetField(name, flags)
