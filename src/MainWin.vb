@@ -357,6 +357,13 @@ Public Class MainWin
                 logger.ErrorFormat(SystemCtx.ErrorText & " C:{0} S:{1}", CurrentCommand, Status)
             End If
 
+        Catch ex As Exception
+            ' A command that throws, such as one with no row in FunctionMatrix, ends as a False
+            ' return does, and TaskInvoker goes on with the next one.
+            logger.Error(ex)
+            SystemCtx.SetError(BTComRelayAppError.FatalError, String.Format("システムエラーが発生しました({0})", ex.Message))
+            ShowNotifyMessage(SystemCtx.ErrorText, ToolTipIcon.Error)
+            StopFsWatcher()
         Finally
             SystemCtx.QueueCount = (TaskQueue.Count)
             SystemCtx.SetContext()

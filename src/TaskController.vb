@@ -187,8 +187,16 @@ Public Class TaskController
             End If
 
             ' A False return raises only the abended event. Exit Sub still runs the Finally,
-            ' so the system context is written on both paths.
-            If Not func(CtrlCtx, SystemCtx, state) Then
+            ' so the system context is written on both paths. A handler that throws counts as
+            ' a False return, so TaskInvoker goes on with the next task.
+            Dim processed As Boolean = False
+            Try
+                processed = func(CtrlCtx, SystemCtx, state)
+            Catch ex As Exception
+                logger.Error(ex)
+                SystemCtx.SetError(BTComRelayAppError.FatalError, String.Format("システムエラーが発生しました({0})", ex.Message))
+            End Try
+            If Not processed Then
                 logger.ErrorFormat(SystemCtx.ErrorText & " C:{0} S:{1}", commandNo, Status)
 
                 'call Task Abended Event
@@ -210,8 +218,8 @@ Public Class TaskController
             End If
 
         Finally
-            ' Runs on success, failure and exception alike. An exception thrown by a handler
-            ' passes on to TaskInvoker after this block.
+            ' Runs on success, failure and exception alike. An exception thrown by one of the
+            ' form's event handlers passes on to TaskInvoker after this block.
             SystemCtx.QueueCount = TaskQueue.Count
             SystemCtx.SetContext()
             logger.DebugFormat("Process Time {0}:{1}.{2,000}  Exec Time {3}:{4}.{5,000}", SystemCtx.GetLap.Minutes, SystemCtx.GetLap.Seconds, SystemCtx.GetLap.Milliseconds, SystemCtx.GetExecLap.Minutes, SystemCtx.GetExecLap.Seconds, SystemCtx.GetExecLap.Milliseconds)
@@ -796,6 +804,9 @@ Public Class TaskController
         Catch ex As Exception
             logger.ErrorFormat("Occur exception...")
             logger.Debug(ex)
+            Dim tmp2 As Object = Status
+            Interlocked.Exchange(tmp2, CommunicationStatus.Idle)
+            Status = tmp2
             Return False
         Finally
             logger.DebugFormat("EFunc_PairingDevice() End({0})", BeforeProcessed)
@@ -1030,6 +1041,9 @@ Public Class TaskController
 
         Catch ex As Exception
             logger.Debug(ex)
+            Dim tmp2 As Object = Status
+            Interlocked.Exchange(tmp2, CommunicationStatus.Idle)
+            Status = tmp2
             Return False
         Finally
             logger.DebugFormat("シリアルポートのクローズ開始")
@@ -1257,6 +1271,9 @@ Public Class TaskController
 
         Catch ex As Exception
             logger.Debug(ex)
+            Dim tmp2 As Object = Status
+            Interlocked.Exchange(tmp2, CommunicationStatus.Idle)
+            Status = tmp2
             Return False
         Finally
             logger.DebugFormat("シリアルポートのクローズ開始")

@@ -57,7 +57,7 @@ Public Class RelayWindowTests
     End Sub
 
     <Fact>
-    Public Sub ADuplicateEntryOrTwoChangedCommandsStopMonitoring()
+    Public Sub ADuplicateEntryTwoChangedCommandsOrACommandThatFailsStopMonitoring()
         Assert.Contains("Error=1,", Raise("system.txt", "（未定義の項目）", "SearchStart=1", "SearchStart=2"))
         Pump(Function() Not Monitoring)
 
@@ -67,6 +67,13 @@ Public Class RelayWindowTests
         Assert.Contains("Error=1,", Raise("system.txt", "（変化項目の重複）", "SearchStart=1", "DeleteStart=1"))
         Pump(Function() Not Monitoring)
         Assert.Equal("", ReadData("search.txt"))
+
+        ' The relay has no handler for a download command; the commands after it still run.
+        Menu("itmStart").PerformClick()
+        Raise("system.txt", "Error=1,システムエラーが発生しました", "SearchStart=1", "DeleteStart=1", "HRCommStart=1")
+        Pump(Function() Not Monitoring)
+        Menu("itmStart").PerformClick()
+        Raise("search.txt", "SearchEnd=2", "SearchStart=2", "DeleteStart=1", "HRCommStart=1")
     End Sub
 
     <Fact>

@@ -127,20 +127,35 @@ Public Class StandardWindowTests
         Assert.Contains("<biko>1階</biko>", DeviceInfoXml())
     End Sub
 
-    <Fact>
-    Public Sub J4_RemoveDeviceUnpairsItAndDropsItFromTheList()
-        Start()
-        Cells(DeviceGrid).Rows(0).Selected = True
+    ''' <summary>
+    ''' Selects the named device alone and confirms its removal.
+    ''' </summary>
+    Private Sub Remove(name As String)
+        Cells(DeviceGrid).ClearSelection()
+        Cells(DeviceGrid).Rows(Enumerable.Range(1, Cells(DeviceGrid).RowCount).First(Function(r) CellText(DeviceGrid, r, 0) = name) - 1).Selected = True
         OnWindow(Of DeviceEntry)(Function(f)
                                      Click(f, "btnRegist")
                                      Return True
                                  End Function)
         Click(Window, "btnRemoveDevice")
-        Pump(Function() Cells(DeviceGrid).RowCount = 0)
+    End Sub
+
+    <Fact>
+    Public Sub J4_RemoveDeviceUnpairsItAndDropsItFromTheList()
+        WriteData("device.txt", "PairingEnd=", "Error=0,", "", "1,COM3,ABC12345,001122334455", "2,COM5,Broken,0011")
+        Start()
+        ' A device whose address cannot be read fails to be removed, and the next removal still runs.
+        Dim message As Text.StringBuilder = Answer()
+        Remove("Broken")
+        Pump(Function() message.Length > 0)
+        Assert.Equal("デバイス削除中にエラーが発生しました。", message.ToString())
+        WaitIdle()
+        Remove("ABC12345")
+        Pump(Function() Cells(DeviceGrid).RowCount = 1)
         WaitIdle()
 
         Assert.DoesNotContain("ABC12345", ReadData("device.txt"))
-        Assert.StartsWith("DeleteEnd=1" & vbCrLf & "Error=0,", ReadData("device.txt"))
+        Assert.StartsWith("DeleteEnd=2" & vbCrLf & "Error=0,", ReadData("device.txt"))
         Assert.Contains("001122334455,ABC12345,1234,0,", RadioState())
     End Sub
 
