@@ -92,7 +92,7 @@ Public MustInherit Class BaseContext
         ' Strips one trailing CRLF so Split does not yield a trailing empty entry, e.g. "A=1" CRLF
         ' "B=2" CRLF gives {"A=1","B=2"}. Empty content gives a one-element array holding an empty
         ' string.
-        If line.LastIndexOf(vbCrLf) = line.Length - 2 Then
+        If line.Length >= 2 AndAlso line.LastIndexOf(vbCrLf) = line.Length - 2 Then
             line = line.Substring(0, line.Length - 2)
         End If
         Return Split(line, vbCrLf)
@@ -102,8 +102,8 @@ Public MustInherit Class BaseContext
         Dim fs As FileStream = Nothing
         Dim sw As StreamWriter = Nothing
         Try
-            ' Waits up to 5000 ms. On timeout the exception goes to the Catch and nothing is
-            ' written.
+            ' Waits up to 5000 ms. On timeout the exception goes to the Catch, nothing is
+            ' written and False is returned.
             rwLock.AcquireWriterLock(5000)
             If AppendMode Then
                 ' FileShare.Read lets ShareReadRaw, which opens with ReadWrite sharing, read the
@@ -117,12 +117,11 @@ Public MustInherit Class BaseContext
             sw = New StreamWriter(fs, CommonUtility.SysEncoding)
             ' The files are CRLF, as ShareRead splits them, whatever Environment.NewLine is.
             sw.Write(Replace(Replace(content, vbCrLf, vbLf), vbLf, vbCrLf))
-
-            rwLock.ReleaseWriterLock()
-
         Catch ex As Exception
             logger.Error(ex)
+            Return False
         Finally
+            If rwLock.IsWriterLockHeld Then rwLock.ReleaseWriterLock()
             If sw IsNot Nothing Then
                 sw.Close()
                 sw = Nothing

@@ -93,8 +93,12 @@ Public Class ContextTests
                      {searched.SearchEnd, searched.ErrorCode.ToString(), searched.ErrorText, searched.DeviceName("1"), searched.DeviceAddress("1")})
 
         Dim connect As New ConnectContext With {.ConnectEnd = "3"}
+        ' A write that fails says so, and the next one, from another thread, is not kept waiting.
+        IO.Directory.CreateDirectory(IO.Path.Combine(DataPath, "connect.txt"))
+        Assert.False(connect.SetContext())
+        IO.Directory.Delete(IO.Path.Combine(DataPath, "connect.txt"))
         connect.DisconnectEnd = "4"
-        connect.SetContext()
+        Assert.True(Task.Run(Function() connect.SetContext()).Result)
         Assert.Equal("DisconnectEnd=4" & vbCrLf & "Error=0," & vbCrLf, ReadData("connect.txt"))
         Dim connected As New ConnectContext()
         Assert.True(connected.GetContext())
