@@ -25,11 +25,11 @@ Module StringDictionaryExtension
     <System.Runtime.CompilerServices.Extension()> _
     Public Function MaxKeyNo(ByVal obj As System.Collections.Specialized.StringDictionary) As String
         ' Starting at "0" makes an empty dictionary return "1". Keys "1", "2" and "10" compare as
-        ' numbers and return "11".
+        ' numbers and return "11". A non-numeric key stays the greatest once it is found.
         Dim max As Object = "0"
         For Each key As Object In obj.Keys
             If IsNumeric(key) Then
-                If CInt(key) > CInt(max) Then max = key
+                If IsNumeric(max) AndAlso CInt(key) > CInt(max) Then max = key
             Else
                 If key.ToString > max.ToString Then max = key
             End If

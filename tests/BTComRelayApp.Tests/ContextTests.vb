@@ -78,6 +78,12 @@ Public Class ContextTests
         devices.AppendDevice("D", "0000000000D0", "COM5")
         Assert.Equal("COM5", devices.AsignedPort("3"))
         Assert.Equal(2, devices.AsignedPort.Count)
+
+        ' A key that is not a number counts as the greatest, so a new device is numbered 1.
+        WriteData("device.txt", "PairingEnd=", "Error=0,", "", "3,COM3,A,0000000000A0", "x,COM4,B,0000000000B0")
+        devices.GetContext()
+        devices.AppendDevice("C", "0000000000C0", "COM5")
+        Assert.Equal("C", devices.DeviceName("1"))
     End Sub
 
     <Fact>
