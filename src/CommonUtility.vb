@@ -49,8 +49,7 @@ Public NotInheritable Class CommonDefine
         End If
         Dim DevicePairingPin As String = System.Configuration.ConfigurationManager.AppSettings("DevicePairingPin")
         If Not String.IsNullOrEmpty(DevicePairingPin) Then
-            ' Passing the value through CInt stores plain number text, so "0042" is kept as "42".
-            _DevicePairingPin = CStr(CInt(DevicePairingPin))
+            _DevicePairingPin = DevicePairingPin
         End If
         Dim UpdateCheckFileUrl As String = System.Configuration.ConfigurationManager.AppSettings("UpdateCheckFileUrl")
         If Not String.IsNullOrEmpty(UpdateCheckFileUrl) Then
@@ -184,7 +183,7 @@ Public NotInheritable Class CommonDefine
 		Alias "GetShortPathNameA" _
 		(ByVal lpszLongPath As String, _
 		ByVal lpszShortPath As System.Text.StringBuilder, _
-		ByVal cchBuffer As Long) As Long
+		ByVal cchBuffer As Integer) As Integer
 
     ''' <summary>
     ''' This has the same signature as FileSystemEventHandler, so FileSystemWatcher handlers fit it.

@@ -10,7 +10,7 @@ Public Class StandardWindowTests
 
     Public Sub New()
         TestHost.Reset()
-        Radio("001122334455,ABC12345,1234,1,COM3", "001122334466,ABC12346,1234,0,", "001122334477,Phone,1234,0,")
+        Radio("001122334455,ABC12345,1234,1,COM3", "001122334466,ABC12346,0042,0,", "001122334477,Phone,1234,0,")
         WriteData("device.txt", "PairingEnd=", "Error=0,", "", "1,COM3,ABC12345,001122334455")
         Window = New MainWinEU()
     End Sub
@@ -75,6 +75,7 @@ Public Class StandardWindowTests
 
     <Fact>
     Public Sub J2_AddDevicePairsItGivesItAPortAndKeepsItsNotes()
+        ' The device's PIN is the setting DevicePairingPin of the tests' App.config, with its leading zero.
         Start()
         Dim listed As New List(Of String)
         RegisterFromSearch("ABC12346", listed)
@@ -85,7 +86,7 @@ Public Class StandardWindowTests
 
         Assert.Equal({"ABC12346", "Phone"}, listed.OrderBy(Function(n) n))
         Assert.Contains("2,COM4,ABC12346,001122334466", ReadData("device.txt"))
-        Assert.Contains("001122334466,ABC12346,1234,1,COM4", RadioState())
+        Assert.Contains("001122334466,ABC12346,0042,1,COM4", RadioState())
         Dim added As Integer = If(CellText(DeviceGrid, 1, 0) = "ABC12346", 1, 2)
         Assert.Equal({"ABC12346", "病棟B", "", "4階"}, Enumerable.Range(0, 4).Select(Function(c) CellText(DeviceGrid, added, c)))
         Assert.Contains("<biko>4階</biko>", DeviceInfoXml())
