@@ -63,10 +63,12 @@ Public Class UpdateCheck
         Dim st As System.IO.Stream = res.GetResponseStream()
 
         If st Is Nothing Then
+            res.Close()
             Return False
         End If
 
         xmlDoc.Load(st)
+        res.Close()
 
         'ノードを取得する
         Dim node As XmlNode = xmlDoc.SelectSingleNode(key)
@@ -130,10 +132,13 @@ Public Class UpdateCheck
         If Me.AutoUpdate Then
             AddHandler WebBrowser1.DocumentCompleted, AddressOf AutoUpdateExecute
         End If
-        WebBrowser1.Navigate(New Uri(pChangelog))
+        WebBrowser1.Navigate(New Uri(If(pChangelog, "about:blank")))
     End Sub
 
     Public Sub AutoUpdateExecute()
+        ' The buttons are disabled below, so only the first completed document starts the
+        ' downloads.
+        If Not btnConfirm.Enabled Then Return
         btnConfirm.Enabled = False
         btnCancel.Enabled = False
 
@@ -219,11 +224,11 @@ Public Class UpdateCheck
 
     Private Sub DownloadFileCompleted(ByVal sender As Object, e As AsyncCompletedEventArgs)
         logger.Debug("DownloadFileCompleted() start")
-        If Not e.Cancelled Then
+        If Not e.Cancelled AndAlso e.Error Is Nothing Then
             logger.Debug("download file replace start")
 
             Dim fPath = Path.Combine(Path.GetDirectoryName(Application.ExecutablePath), Path.GetFileName(Me.pDpath))
-            File.Move(fPath, fPath + "." + Now.ToString("yyyyMMddHHmmss"))
+            If File.Exists(fPath) Then File.Move(fPath, fPath + "." + Now.ToString("yyyyMMddHHmmss"))
             File.Copy(pDpath, fPath)
 
             If Me.pUrlList.Count > 0 Then

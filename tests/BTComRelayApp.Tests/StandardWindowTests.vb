@@ -273,19 +273,21 @@ Public Class StandardWindowTests
     End Sub
 
     <Fact>
-    Public Sub J10_ANewerVersionOnTheUpdateServerOpensTheUpdateDialogAfterStart()
-        SetSetting("_UpdateCheckFileUrl", UpdateXml("9.9.9.9"))
-        Using updating As New MainWinEU()
-            Dim shown As Boolean = False
-            OnWindow(Of UpdateCheck)(Function(f)
-                                         shown = True
-                                         Click(f, "btnCancel")
-                                         Return True
-                                     End Function)
-            updating.Show()
-            Pump(Function() shown)
-            Pump(Function() Not Application.OpenForms.OfType(Of UpdateCheck)().Any())
-        End Using
+    Public Sub J10_ANewerVersionOnTheUpdateServerOpensTheUpdateDialogAfterStartWithOrWithoutAChangeLog()
+        For Each changelog In {True, False}
+            SetSetting("_UpdateCheckFileUrl", UpdateXml("9.9.9.9", changelog))
+            Using updating As New MainWinEU()
+                Dim shown As Boolean = False
+                OnWindow(Of UpdateCheck)(Function(f)
+                                             shown = True
+                                             Click(f, "btnCancel")
+                                             Return True
+                                         End Function)
+                updating.Show()
+                Pump(Function() shown)
+                Pump(Function() Not Application.OpenForms.OfType(Of UpdateCheck)().Any())
+            End Using
+        Next
     End Sub
 
     <Fact>

@@ -24,7 +24,7 @@ Public Class TaskAndUpdateTests
     End Sub
 
     ''' <summary>
-    ''' Each check reads its own file: CheckUpdate leaves the response it read open.
+    ''' Writes the update information to a file of its own and checks it.
     ''' </summary>
     Private Shared Function Check(item As String) As Boolean
         Dim xml As String = Path.Combine(WorkPath, Guid.NewGuid().ToString() & ".xml")

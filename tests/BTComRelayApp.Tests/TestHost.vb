@@ -51,12 +51,13 @@ Public Module TestHost
     End Function
 
     ''' <summary>
-    ''' Writes the update information of that version, its change log the file itself, and returns its URL.
+    ''' Writes the update information of that version, its change log the file itself unless there is none,
+    ''' and returns its URL.
     ''' </summary>
-    Public Function UpdateXml(version As String) As String
+    Public Function UpdateXml(version As String, Optional changelog As Boolean = True) As String
         Dim xml As String = Path.Combine(WorkPath, "update.xml")
         File.WriteAllText(xml, "<item><version>" & version & "</version><url>http://127.0.0.1:1/BTComRelayApp.exe.config</url>" &
-                          "<changelog>" & New Uri(xml).AbsoluteUri & "</changelog></item>")
+                          If(changelog, "<changelog>" & New Uri(xml).AbsoluteUri & "</changelog>", "") & "</item>")
         Return New Uri(xml).AbsoluteUri
     End Function
 
