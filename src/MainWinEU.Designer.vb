@@ -383,7 +383,7 @@ Partial Public Class MainWinEU
         '
         'HelpProvider1
         '
-        Me.HelpProvider1.HelpNamespace = "C:\Users\qualeza\Documents\SpeedHelpPad\Project\BTComRelayApp\BTComRelayApp.chm"
+        Me.HelpProvider1.HelpNamespace = System.IO.Path.Combine(Application.StartupPath, "BTComRelayApp.chm")
         '
         'MainWinEU
         '
