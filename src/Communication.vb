@@ -121,10 +121,10 @@ Public Class Communication
         ' after Close before the next DoSequence.
         If _Singleton Is Nothing Then
             '排他処理を行う
-            Threading.Interlocked.Exchange(Of Communication)(_Singleton, New Communication)
+            Threading.Interlocked.CompareExchange(Of Communication)(_Singleton, New Communication, Nothing)
         End If
         If ReceiveTimerEvent Is Nothing Then
-            Threading.Interlocked.Exchange(Of Threading.ManualResetEvent)(ReceiveTimerEvent, New Threading.ManualResetEvent(False))
+            Threading.Interlocked.CompareExchange(Of Threading.ManualResetEvent)(ReceiveTimerEvent, New Threading.ManualResetEvent(False), Nothing)
         End If
         Return _Singleton
     End Function
@@ -301,6 +301,8 @@ Public Class Communication
                 logger.Debug("SerialPort Open()")
             End If
             Me.SerialPort.WriteTimeout = CommonDefine.SerialPortWriteTimeout
+            ' Reset before the request is written, so a reply that comes at once is not lost.
+            ReceiveTimerEvent.Reset()
             Me.SerialPort.Write(sBin, 0, sBin.Length)
         Catch ex As Exception
             ErrorCode = BTComRelayAppError.ComPortSendError
@@ -312,7 +314,6 @@ Public Class Communication
         logger.Debug("Send Complete")
 
         'データ要求の応答待ち
-        ReceiveTimerEvent.Reset()
         ' Waits at most the read timeout. The result comes from the completion flag and ErrorCode,
         ' not from whether the wait timed out.
         ReceiveTimerEvent.WaitOne(CommonDefine.SerialPortReadTimeout)
