@@ -102,12 +102,13 @@ Public Class DeviceSearch
                 ' DeviceSearch_KeyUp only sees keys while KeyPreview is on, so it is off while the
                 ' confirmation is open and restored after it closes.
                 Me.KeyPreview = False
-                Dim dlg As New MessageForm(MessageFormType.ConfirmMessage, "このデバイスは計測機器ではないかもしれません。" & vbCrLf & "登録を続けますか？")
-                dlg.ShowDialog()
-                Me.KeyPreview = True
-                If dlg.DialogUserResponse = DialogUserResponse.Cancel Then
-                    Return
-                End If
+                Using dlg As New MessageForm(MessageFormType.ConfirmMessage, "このデバイスは計測機器ではないかもしれません。" & vbCrLf & "登録を続けますか？")
+                    dlg.ShowDialog()
+                    Me.KeyPreview = True
+                    If dlg.DialogUserResponse = DialogUserResponse.Cancel Then
+                        Return
+                    End If
+                End Using
             End If
 
             ' Set before closing. The caller reads this together with DeviceName, DeviceId and
@@ -121,8 +122,9 @@ Public Class DeviceSearch
 
             Me.Close()
         Else
-            Dim dlg As New MessageForm(MessageFormType.ErrorMessage, "デバイスを選択してください。")
-            dlg.ShowDialog()
+            Using dlg As New MessageForm(MessageFormType.ErrorMessage, "デバイスを選択してください。")
+                dlg.ShowDialog()
+            End Using
         End If
     End Sub
 
@@ -289,6 +291,9 @@ Public Class DeviceSearch
     Private Sub TaskAbendedEvent()
         logger.Debug("TaskAbendedEvent() start")
         lblStatusMessage.Text = "デバイス検索中にエラーが発生しました。"
+        PrgIndicator.Stop()
+        PrgIndicator.Visible = False
+        ProgressBar.Visible = False
         ChangeScreenMode(ScreenMode.Abended)
     End Sub
 

@@ -483,7 +483,7 @@ Public Class MainWinEU
         Else
             If ProgressIndicatorTimer IsNot Nothing Then
                 ' Stops the periodic ticks so the bar stops moving once the work has ended.
-                ProgressIndicatorTimer.Change(0, Threading.Timeout.Infinite)
+                ProgressIndicatorTimer.Dispose()
             End If
             ProgressIndicatorTimer = Nothing
             PrgIndicator.Stop()
