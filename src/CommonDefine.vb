@@ -337,28 +337,28 @@ Public NotInheritable Class CommonUtility
             Dim query As String = "SELECT * FROM Win32_PNPEntity WHERE " & _
                 "ClassGuid='{4D36E978-E325-11CE-BFC1-08002BE10318}' " & _
                 "AND Name LIKE '%(COM%)'"
-            Dim searcher As New System.Management.ManagementObjectSearcher(query)
-            Dim items = searcher.Get()
-            For Each item As System.Management.ManagementObject In items
-                logger.DebugFormat("DeviceID:{0} {1}", item.GetPropertyValue("DeviceID"), item.GetPropertyValue("PNPDeviceID"))
+            Using searcher As New System.Management.ManagementObjectSearcher(query), items = searcher.Get()
+                For Each item As System.Management.ManagementObject In items
+                    logger.DebugFormat("DeviceID:{0} {1}", item.GetPropertyValue("DeviceID"), item.GetPropertyValue("PNPDeviceID"))
 
-                ' The device matches when the last '&'-separated part of PNPDeviceID starts with
-                ' DeviceAddress. The first match wins.
-                Dim value = Split(item.GetPropertyValue("PNPDeviceID"), "&")
-                logger.DebugFormat("array count:{0} [{1}]", IIf(IsNothing(value) = False, value.Length, 0), IIf(IsNothing(value) = False, value.Last(), String.Empty))
-                If IsNothing(value) = False AndAlso value.Length > 0 Then
-                    If value.Last().StartsWith(DeviceAddress.ToString()) Then
-                        Dim PortName As String = CStr(item.GetPropertyValue("Name"))
-                        logger.DebugFormat("Sampling PortName[{0}]", PortName)
-                        ' For "Port (COM5)" this yields "COM5".
-                        Dim items2 = Split(PortName, "(")
-                        If items2.Last().StartsWith("COM") Then
-                            resultComPort = Replace(items2.Last(), ")", "")
-                            Exit For
+                    ' The device matches when the last '&'-separated part of PNPDeviceID starts with
+                    ' DeviceAddress. The first match wins.
+                    Dim value = Split(item.GetPropertyValue("PNPDeviceID"), "&")
+                    logger.DebugFormat("array count:{0} [{1}]", IIf(IsNothing(value) = False, value.Length, 0), IIf(IsNothing(value) = False, value.Last(), String.Empty))
+                    If IsNothing(value) = False AndAlso value.Length > 0 Then
+                        If value.Last().StartsWith(DeviceAddress.ToString()) Then
+                            Dim PortName As String = CStr(item.GetPropertyValue("Name"))
+                            logger.DebugFormat("Sampling PortName[{0}]", PortName)
+                            ' For "Port (COM5)" this yields "COM5".
+                            Dim items2 = Split(PortName, "(")
+                            If items2.Last().StartsWith("COM") Then
+                                resultComPort = Replace(items2.Last(), ")", "")
+                                Exit For
+                            End If
                         End If
                     End If
-                End If
-            Next
+                Next
+            End Using
         Catch ex As Exception
             ' WMI failures are only logged, and the result stays an empty string.
             logger.Debug(ex)

@@ -413,10 +413,11 @@ Public Class MainWin
             Dim bdi() As BluetoothDeviceInfo = Nothing
 
             Try
-                Dim BC As New InTheHand.Net.Sockets.BluetoothClient
+                Using BC As New InTheHand.Net.Sockets.BluetoothClient
 
-                ' A1
-                bdi = BC.DiscoverDevices(255, True, True, True)
+                    ' A1
+                    bdi = BC.DiscoverDevices(255, True, True, True)
+                End Using
 
                 '
                 ' B1
@@ -900,26 +901,27 @@ Public Class MainWin
         Try
             ' The query keeps entries of that device class whose Name contains "(COM". Any WMI
             ' error is only logged and gives an empty result, the same as no match.
-            Dim searcher = New ManagementObjectSearcher("SELECT * FROM Win32_PNPEntity WHERE ClassGuid='{4D36E978-E325-11CE-BFC1-08002BE10318}' AND Name LIKE '%(COM%)'")
-            For Each m As ManagementObject In searcher.Get
-                logger.DebugFormat("DeviceID:{0} {1}", m.GetPropertyValue("DeviceID"), m.GetPropertyValue("PNPDeviceID"))
-                Dim SplitArray() As String = Split(m.GetPropertyValue("PNPDeviceID"), "&")
-                logger.DebugFormat("array count:{0} [{1}]", IIf(Not IsNothing(SplitArray), SplitArray.Length, 0), IIf(Not IsNothing(SplitArray), SplitArray.Last, String.Empty))
-                ' Matches when the last '&'-separated part of PNPDeviceID begins with the address.
-                ' For example, a last part of 001122334455_X matches the address 001122334455. The
-                ' first match wins.
-                If Not IsNothing(SplitArray) AndAlso SplitArray.Length > 0 AndAlso SplitArray.Last.StartsWith(DeviceAddress.ToString) Then
-                    Dim portName As String = m.GetPropertyValue("Name")
-                    logger.DebugFormat("Sampling PortName[{0}]", portName)
-                    ' The port name is the text after the last '(' with ')' removed. For example,
-                    ' "Serial link (COM5)" gives "COM5".
-                    Dim PortArray() As String = Split(portName, "(")
-                    If PortArray.Last.StartsWith("COM") Then
-                        retval = Replace(PortArray.Last, ")", "")
-                        Exit For
+            Using searcher = New ManagementObjectSearcher("SELECT * FROM Win32_PNPEntity WHERE ClassGuid='{4D36E978-E325-11CE-BFC1-08002BE10318}' AND Name LIKE '%(COM%)'"), results = searcher.Get
+                For Each m As ManagementObject In results
+                    logger.DebugFormat("DeviceID:{0} {1}", m.GetPropertyValue("DeviceID"), m.GetPropertyValue("PNPDeviceID"))
+                    Dim SplitArray() As String = Split(m.GetPropertyValue("PNPDeviceID"), "&")
+                    logger.DebugFormat("array count:{0} [{1}]", IIf(Not IsNothing(SplitArray), SplitArray.Length, 0), IIf(Not IsNothing(SplitArray), SplitArray.Last, String.Empty))
+                    ' Matches when the last '&'-separated part of PNPDeviceID begins with the address.
+                    ' For example, a last part of 001122334455_X matches the address 001122334455. The
+                    ' first match wins.
+                    If Not IsNothing(SplitArray) AndAlso SplitArray.Length > 0 AndAlso SplitArray.Last.StartsWith(DeviceAddress.ToString) Then
+                        Dim portName As String = m.GetPropertyValue("Name")
+                        logger.DebugFormat("Sampling PortName[{0}]", portName)
+                        ' The port name is the text after the last '(' with ')' removed. For example,
+                        ' "Serial link (COM5)" gives "COM5".
+                        Dim PortArray() As String = Split(portName, "(")
+                        If PortArray.Last.StartsWith("COM") Then
+                            retval = Replace(PortArray.Last, ")", "")
+                            Exit For
+                        End If
                     End If
-                End If
-            Next
+                Next
+            End Using
         Catch ex As Exception
             logger.Debug(ex)
         End Try

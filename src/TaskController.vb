@@ -264,10 +264,11 @@ Public Class TaskController
             'Bluetoothデバイスのディスカバリ
             Dim devices() As InTheHand.Net.Sockets.BluetoothDeviceInfo = Nothing
             Try
-                Dim BTC As New InTheHand.Net.Sockets.BluetoothClient
-                ' 32feet arguments: at most 255 devices, unknown ones only (neither
-                ' authenticated nor remembered), and not limited to discoverable devices.
-                devices = BTC.DiscoverDevices(255, False, False, True, False)
+                Using BTC As New InTheHand.Net.Sockets.BluetoothClient
+                    ' 32feet arguments: at most 255 devices, unknown ones only (neither
+                    ' authenticated nor remembered), and not limited to discoverable devices.
+                    devices = BTC.DiscoverDevices(255, False, False, True, False)
+                End Using
 
                 '検出されたDeviceNameがすべてCoDとDevAdの組み合わせになっているか？
                 Dim NotRefresh As Boolean = False

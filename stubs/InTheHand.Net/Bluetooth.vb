@@ -91,7 +91,15 @@ Namespace InTheHand.Net
 End Namespace
 
 Namespace InTheHand.Net.Sockets
+    ''' <summary>
+    ''' The stand-in holds no socket, so Dispose has nothing to release.
+    ''' </summary>
     Public Class BluetoothClient
+        Implements IDisposable
+
+        Public Sub Dispose() Implements IDisposable.Dispose
+        End Sub
+
         Public Function DiscoverDevices(maxDevices As Integer, authenticated As Boolean, remembered As Boolean, unknown As Boolean) As BluetoothDeviceInfo()
             Return DiscoverDevices(maxDevices, authenticated, remembered, unknown, False)
         End Function

@@ -5,12 +5,29 @@ Imports InTheHand.Net
 
 Namespace System.Management
     Public Class ManagementObjectSearcher
+        Inherits ComponentModel.Component
+
         Public Sub New(queryString As String)
         End Sub
 
-        Public Function [Get]() As ManagementObject()
-            Return RadioState.Load().Where(Function(d) d.ComPort <> "").Select(Function(d) New ManagementObject(d.Address, d.ComPort)).ToArray()
+        Public Function [Get]() As ManagementObjectCollection
+            Return New ManagementObjectCollection(RadioState.Load().Where(Function(d) d.ComPort <> "").Select(Function(d) New ManagementObject(d.Address, d.ComPort)).ToList())
         End Function
+    End Class
+
+    ''' <summary>
+    ''' The objects that a search found; the stand-in holds nothing to release.
+    ''' </summary>
+    Public Class ManagementObjectCollection
+        Inherits Collections.ObjectModel.ReadOnlyCollection(Of ManagementObject)
+        Implements IDisposable
+
+        Friend Sub New(found As IList(Of ManagementObject))
+            MyBase.New(found)
+        End Sub
+
+        Public Sub Dispose() Implements IDisposable.Dispose
+        End Sub
     End Class
 
     Public Class ManagementObject
