@@ -81,12 +81,7 @@ Public Class TaskController
     Public Sub InitTaskController()
         ControlCtx.Clear()
         ControlCtx.BackupPropatyList()
-        ' Interlocked.Exchange replaces only the boxed local copy. Status itself changes at
-        ' the assignment that follows, and every status change in this class uses this same
-        ' three-line pattern.
-        Dim tmp As Object = Status
-        Interlocked.Exchange(tmp, CommunicationStatus.Idle)
-        Status = tmp
+        Interlocked.Exchange(Status, CommunicationStatus.Idle)
     End Sub
 
     Public Sub AppendTask(ByVal TargetForm As PForm, ByVal CompleteEvent As TaskCompletedEventDelegate, ByVal StartEvent As TaskStartedEventDelegate, ByVal AbendEvent As TaskAbendedEventDelegate, Optional ByVal ProgressEvent As TaskProgressEventDelegate = Nothing)
@@ -251,9 +246,7 @@ Public Class TaskController
         logger.Debug("EFunc_SearchDevice() Start")
         Dim BeforeProcessed As Boolean = False
         Try
-            Dim tmp As Object = Status
-            Interlocked.Exchange(tmp, CommunicationStatus.SearchDevice)
-            Status = tmp
+            Interlocked.Exchange(Status, CommunicationStatus.SearchDevice)
 
             Dim devCtx As New DeviceContext()
             devCtx.GetContext()
@@ -299,9 +292,7 @@ Public Class TaskController
                 SearchCtx.SetContext()
                 logger.Error(ex)
 
-                Dim tmp2 As Object = Status
-                Interlocked.Exchange(tmp2, CommunicationStatus.Idle)
-                Status = tmp2
+                Interlocked.Exchange(Status, CommunicationStatus.Idle)
                 Return True
             End Try
 
@@ -340,9 +331,7 @@ Public Class TaskController
             SearchCtx.SetNoError(New BaseContext() {sc})
             SearchCtx.SetContext()
 
-            Dim tmp3 As Object = Status
-            Interlocked.Exchange(tmp3, CommunicationStatus.Idle)
-            Status = tmp3
+            Interlocked.Exchange(Status, CommunicationStatus.Idle)
 
             BeforeProcessed = True
 
@@ -364,9 +353,7 @@ Public Class TaskController
 
         Dim BeforeProcessed As Boolean = False
         Try
-            Dim tmp As Object = Status
-            Interlocked.Exchange(tmp, CommunicationStatus.Connect)
-            Status = tmp
+            Interlocked.Exchange(Status, CommunicationStatus.Connect)
 
             logger.Debug("----- ctrl.txt(EFunc_Connect() Start) -----")
             logger.Debug(cc.LastLoadPlainText)
@@ -410,18 +397,14 @@ Public Class TaskController
                 conCtx.SetNoError(New BaseContext() {sc})
                 conCtx.SetContext()
 
-                Dim tmp2 As Object = Status
-                Interlocked.Exchange(tmp2, CommunicationStatus.InConnection)
-                Status = tmp2
+                Interlocked.Exchange(Status, CommunicationStatus.InConnection)
 
                 BeforeProcessed = True
             Else
                 conCtx.SetError(com.ErrorCode, com.ErrorMessage, New BaseContext() {sc})
                 conCtx.SetContext()
 
-                Dim tmp2 As Object = Status
-                Interlocked.Exchange(tmp2, CommunicationStatus.Idle)
-                Status = tmp2
+                Interlocked.Exchange(Status, CommunicationStatus.Idle)
                 Return True
             End If
         Finally
@@ -441,9 +424,7 @@ Public Class TaskController
 
         Dim BeforeProcessed As Boolean
         Try
-            Dim tmp As Object = Status
-            Interlocked.Exchange(tmp, CommunicationStatus.Disconnect)
-            Status = tmp
+            Interlocked.Exchange(Status, CommunicationStatus.Disconnect)
 
             Dim conCtx As New ConnectContext()
             conCtx.DisconnectEnd = cc.GetProperty(ControlEntry.DisconnectStart)
@@ -454,9 +435,7 @@ Public Class TaskController
             conCtx.SetNoError(New BaseContext() {sc})
             conCtx.SetContext()
 
-            Dim tmp2 As Object = Status
-            Interlocked.Exchange(tmp2, CommunicationStatus.Idle)
-            Status = tmp2
+            Interlocked.Exchange(Status, CommunicationStatus.Idle)
 
             BeforeProcessed = True
 
@@ -476,9 +455,7 @@ Public Class TaskController
         logger.Debug("EFunc_Transmit() Start")
         Dim BeforeProcessed As Boolean
         Try
-            Dim tmp As Object = Status
-            Interlocked.Exchange(tmp, CommunicationStatus.DataTransmit)
-            Status = tmp
+            Interlocked.Exchange(Status, CommunicationStatus.DataTransmit)
 
             Dim recvCtx As New RecvContext()
             recvCtx.RecvEnd = cc.GetProperty(ControlEntry.SendStart)
@@ -497,9 +474,7 @@ Public Class TaskController
                 Catch ex As Exception
                     recvCtx.SetError(BTComRelayAppError.CannotOpenSendText, "send.txtがオープンできません", New BaseContext() {sc})
                     recvCtx.SetContext()
-                    Dim tmp2 As Object = Status
-                    Interlocked.Exchange(tmp2, CommunicationStatus.InConnection)
-                    Status = tmp2
+                    Interlocked.Exchange(Status, CommunicationStatus.InConnection)
                     Return True
                 End Try
 
@@ -513,9 +488,7 @@ Public Class TaskController
                     recvCtx.SetError(com.ErrorCode, com.ErrorMessage, New BaseContext() {sc})
                     recvCtx.SetContext()
 
-                    Dim tmp2 As Object = Status
-                    Interlocked.Exchange(tmp2, CommunicationStatus.InConnection)
-                    Status = tmp2
+                    Interlocked.Exchange(Status, CommunicationStatus.InConnection)
                     Return True
                 End If
 
@@ -536,17 +509,13 @@ Public Class TaskController
                 recvCtx.SetError(BTComRelayAppError.ComPortNotOpened, "シリアルポートがオープンしていません", New BaseContext() {sc})
                 recvCtx.SetContext()
 
-                Dim tmp2 As Object = Status
-                Interlocked.Exchange(tmp2, CommunicationStatus.Idle)
-                Status = tmp2
+                Interlocked.Exchange(Status, CommunicationStatus.Idle)
                 Return True
             End If
             recvCtx.SetNoError(New BaseContext() {sc})
             recvCtx.SetContext()
 
-            Dim tmp3 As Object = Status
-            Interlocked.Exchange(tmp3, CommunicationStatus.InConnection)
-            Status = tmp3
+            Interlocked.Exchange(Status, CommunicationStatus.InConnection)
             BeforeProcessed = True
 
         Catch ex As Exception
@@ -635,9 +604,7 @@ Public Class TaskController
 
         Dim BeforeProcessed As Boolean = False
         Try
-            Dim tmp As Object = Status
-            Interlocked.Exchange(tmp, CommunicationStatus.Pairing)
-            Status = tmp
+            Interlocked.Exchange(Status, CommunicationStatus.Pairing)
 
             'デバイス一覧テーブルよりペアリング対象デバイス情報を取得
             Dim targetPin As String = cc.GetProperty(ControlEntry.PairingPIN)
@@ -662,9 +629,7 @@ Public Class TaskController
                 logger.ErrorFormat("ペアリングするデバイス(DeviceNo=[{0}])をsearch.txtから取得できませんでした", targetDevice)
                 Device.SetError(BTComRelayAppError.PairingNoNotInSearchFile, "ペアリングするデバイスをsearch.txtから取得できませんでした", New BaseContext() {sc})
                 Device.SetContext()
-                Dim tmp2 As Object = Status
-                Interlocked.Exchange(tmp2, CommunicationStatus.Idle)
-                Status = tmp2
+                Interlocked.Exchange(Status, CommunicationStatus.Idle)
                 Return False
             End If
 
@@ -680,9 +645,7 @@ Public Class TaskController
                 logger.Error("Bluetooth機器にPINを設定できませんでした")
                 Device.SetError(BTComRelayAppError.CannotPairingBluetoothDeviceSetPIN, "ペアリング時にエラーが発生しました", New BaseContext() {sc})
                 Device.SetContext()
-                Dim tmp2 As Object = Status
-                Interlocked.Exchange(tmp2, CommunicationStatus.Idle)
-                Status = tmp2
+                Interlocked.Exchange(Status, CommunicationStatus.Idle)
                 Return False
             End If
 
@@ -723,9 +686,7 @@ Public Class TaskController
                             logger.ErrorFormat("Bluetooth機器とペアリングできませんでした (リトライオーバー RetryCount=[{0}] RetryCount2=[{1}])", nRetryCount, nRetryCount2)
                             Device.SetError(BTComRelayAppError.CannotPairingBluetoothDevice, "ペアリング時にエラーが発生しました", New BaseContext() {sc})
                             Device.SetContext()
-                            Dim tmp2 As Object = Status
-                            Interlocked.Exchange(tmp2, CommunicationStatus.Idle)
-                            Status = tmp2
+                            Interlocked.Exchange(Status, CommunicationStatus.Idle)
                             Return False
                         End If
                     End If
@@ -780,9 +741,7 @@ Public Class TaskController
                         logger.ErrorFormat("ComPort取得リトライオーバー (RetryCount=[{0}] DeviceAddress=[{1}])", nRetryCount, DeviceAddress.ToString)
                         Device.SetError(BTComRelayAppError.CannotFindComPort, "COMポートが検出できませんでした", New BaseContext() {sc})
                         Device.SetContext()
-                        Dim tmp2 As Object = Status
-                        Interlocked.Exchange(tmp2, CommunicationStatus.Idle)
-                        Status = tmp2
+                        Interlocked.Exchange(Status, CommunicationStatus.Idle)
                         Return False
                     End If
                 End If
@@ -797,17 +756,13 @@ Public Class TaskController
             Device.SetNoError(New BaseContext() {sc})
             Device.SetContext()
 
-            Dim tmp3 As Object = Status
-            Interlocked.Exchange(tmp3, CommunicationStatus.Idle)
-            Status = tmp3
+            Interlocked.Exchange(Status, CommunicationStatus.Idle)
             BeforeProcessed = True
 
         Catch ex As Exception
             logger.ErrorFormat("Occur exception...")
             logger.Debug(ex)
-            Dim tmp2 As Object = Status
-            Interlocked.Exchange(tmp2, CommunicationStatus.Idle)
-            Status = tmp2
+            Interlocked.Exchange(Status, CommunicationStatus.Idle)
             Return False
         Finally
             logger.DebugFormat("EFunc_PairingDevice() End({0})", BeforeProcessed)
@@ -848,9 +803,7 @@ Public Class TaskController
 
 
         Try
-            Dim tmp As Object = Status
-            Interlocked.Exchange(tmp, CommunicationStatus.Connect)
-            Status = tmp
+            Interlocked.Exchange(Status, CommunicationStatus.Connect)
 
             'デバイス一覧テーブルより接続対象デバイス情報を取得
             Dim targetDevice As String = cc.GetProperty(ControlEntry.ConnectDevice)
@@ -894,9 +847,7 @@ Public Class TaskController
                         Continue Do
                     Else
                         logger.ErrorFormat("シリアルポートのオープン リトライオーバー (PortName=[{0}] DeviceName=[{1}] DeviceAddress=[{2}])", com.PortName, com.DeviceName, com.DeviceAddress)
-                        Dim tmp2 As Object = Status
-                        Interlocked.Exchange(tmp2, CommunicationStatus.Idle)
-                        Status = tmp2
+                        Interlocked.Exchange(Status, CommunicationStatus.Idle)
                         Return False
                     End If
                 End If
@@ -915,9 +866,7 @@ Public Class TaskController
                 state.TargetForm.Invoke(state.TaskProgressEventHandler, Me, param)
             End If
 
-            tmp = Status
-            Interlocked.Exchange(tmp, CommunicationStatus.DataTransmit)
-            Status = tmp
+            Interlocked.Exchange(Status, CommunicationStatus.DataTransmit)
 
             Dim requestData As String = String.Empty
             Dim responseData As String = String.Empty
@@ -928,9 +877,7 @@ Public Class TaskController
             Else
                 'シーケンス失敗
                 logger.ErrorFormat("シリアル通信(HR0要求) 失敗")
-                Dim tmp2 As Object = Status
-                Interlocked.Exchange(tmp2, CommunicationStatus.Idle)
-                Status = tmp2
+                Interlocked.Exchange(Status, CommunicationStatus.Idle)
                 Return False
             End If
 
@@ -971,9 +918,7 @@ Public Class TaskController
                             'OK
                         Else
                             logger.Error("シリアル通信(HR1要求) 失敗")
-                            Dim tmp2 As Object = Status
-                            Interlocked.Exchange(tmp2, CommunicationStatus.Idle)
-                            Status = tmp2
+                            Interlocked.Exchange(Status, CommunicationStatus.Idle)
                             Return False
                         End If
 
@@ -1004,23 +949,17 @@ Public Class TaskController
                         'Activityなし
                         Me.HR_NoData = True
                     End If
-                    Dim tmp2 As Object = Status
-                    Interlocked.Exchange(tmp2, CommunicationStatus.Idle)
-                    Status = tmp2
+                    Interlocked.Exchange(Status, CommunicationStatus.Idle)
 
                     Return False
                 End If
             Else '失敗時にNAKが返ってきた場合
                 logger.DebugFormat("シリアル通信(HR0応答：NAK)")
-                Dim tmp2 As Object = Status
-                Interlocked.Exchange(tmp2, CommunicationStatus.Idle)
-                Status = tmp2
+                Interlocked.Exchange(Status, CommunicationStatus.Idle)
                 Return False
             End If
 
-            tmp = Status
-            Interlocked.Exchange(tmp, CommunicationStatus.Disconnect)
-            Status = tmp
+            Interlocked.Exchange(Status, CommunicationStatus.Disconnect)
 
             '切断処理
 
@@ -1035,16 +974,12 @@ Public Class TaskController
                 state.TargetForm.Invoke(state.TaskProgressEventHandler, Me, param)
             End If
 
-            tmp = Status
-            Interlocked.Exchange(tmp, CommunicationStatus.Idle)
-            Status = tmp
+            Interlocked.Exchange(Status, CommunicationStatus.Idle)
             BeforeProcessed = True
 
         Catch ex As Exception
             logger.Debug(ex)
-            Dim tmp2 As Object = Status
-            Interlocked.Exchange(tmp2, CommunicationStatus.Idle)
-            Status = tmp2
+            Interlocked.Exchange(Status, CommunicationStatus.Idle)
             Return False
         Finally
             logger.DebugFormat("シリアルポートのクローズ開始")
@@ -1085,9 +1020,7 @@ Public Class TaskController
         End If
 
         Try
-            Dim tmp As Object = Status
-            Interlocked.Exchange(tmp, CommunicationStatus.Connect)
-            Status = tmp
+            Interlocked.Exchange(Status, CommunicationStatus.Connect)
 
             'デバイス一覧テーブルより接続対象デバイス情報を取得
             Dim targetDevice As String = cc.GetProperty(ControlEntry.ConnectDevice)
@@ -1126,9 +1059,7 @@ Public Class TaskController
                         Continue Do
                     Else
                         logger.ErrorFormat("シリアルポートのオープン リトライオーバー (PortName=[{0}] DeviceName=[{1}] DeviceAddress=[{2}])", com.PortName, com.DeviceName, com.DeviceAddress)
-                        Dim tmp2 As Object = Status
-                        Interlocked.Exchange(tmp2, CommunicationStatus.Idle)
-                        Status = tmp2
+                        Interlocked.Exchange(Status, CommunicationStatus.Idle)
                         Return False
                     End If
                 End If
@@ -1147,9 +1078,7 @@ Public Class TaskController
                 state.TargetForm.Invoke(state.TaskProgressEventHandler, Me, param)
             End If
 
-            tmp = Status
-            Interlocked.Exchange(tmp, CommunicationStatus.DataTransmit)
-            Status = tmp
+            Interlocked.Exchange(Status, CommunicationStatus.DataTransmit)
 
             Dim requestData As String = String.Empty
             Dim responseData As String = String.Empty
@@ -1160,9 +1089,7 @@ Public Class TaskController
             Else
                 'シーケンス失敗
                 logger.ErrorFormat("シリアル通信(RR0要求) 失敗")
-                Dim tmp2 As Object = Status
-                Interlocked.Exchange(tmp2, CommunicationStatus.Idle)
-                Status = tmp2
+                Interlocked.Exchange(Status, CommunicationStatus.Idle)
                 Return False
             End If
 
@@ -1203,9 +1130,7 @@ Public Class TaskController
                             'OK
                         Else
                             logger.Error("シリアル通信(RR1要求) 失敗")
-                            Dim tmp2 As Object = Status
-                            Interlocked.Exchange(tmp2, CommunicationStatus.Idle)
-                            Status = tmp2
+                            Interlocked.Exchange(Status, CommunicationStatus.Idle)
                             Return False
                         End If
 
@@ -1234,23 +1159,17 @@ Public Class TaskController
                         'Activityなし
                         Me.RR_NoData = True
                     End If
-                    Dim tmp2 As Object = Status
-                    Interlocked.Exchange(tmp2, CommunicationStatus.Idle)
-                    Status = tmp2
+                    Interlocked.Exchange(Status, CommunicationStatus.Idle)
 
                     Return False
                 End If
             Else '失敗時にNAKが返ってきた場合
                 logger.DebugFormat("シリアル通信(RR0応答：NAK)")
-                Dim tmp2 As Object = Status
-                Interlocked.Exchange(tmp2, CommunicationStatus.Idle)
-                Status = tmp2
+                Interlocked.Exchange(Status, CommunicationStatus.Idle)
                 Return False
             End If
 
-            tmp = Status
-            Interlocked.Exchange(tmp, CommunicationStatus.Disconnect)
-            Status = tmp
+            Interlocked.Exchange(Status, CommunicationStatus.Disconnect)
 
             '切断処理
 
@@ -1265,16 +1184,12 @@ Public Class TaskController
                 state.TargetForm.Invoke(state.TaskProgressEventHandler, Me, param)
             End If
 
-            tmp = Status
-            Interlocked.Exchange(tmp, CommunicationStatus.Idle)
-            Status = tmp
+            Interlocked.Exchange(Status, CommunicationStatus.Idle)
             BeforeProcessed = True
 
         Catch ex As Exception
             logger.Debug(ex)
-            Dim tmp2 As Object = Status
-            Interlocked.Exchange(tmp2, CommunicationStatus.Idle)
-            Status = tmp2
+            Interlocked.Exchange(Status, CommunicationStatus.Idle)
             Return False
         Finally
             logger.DebugFormat("シリアルポートのクローズ開始")
