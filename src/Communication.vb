@@ -326,7 +326,7 @@ Public Class Communication
 
         ' Covers a timeout, an ErrorReceived or PinChanged wake-up, and an incomplete Type1 reply.
         ' An error code already set by the handler is kept.
-        If Not ReceiveSequenceCompleteFlag AndAlso ErrorCode = 0 Then
+        If Not ReceiveSequenceCompleteFlag AndAlso ErrorCode = BTComRelayAppError.NoError Then
             'エラーコードを設定していない原因で通信が正常に完了していない場合
             ErrorCode = BTComRelayAppError.FatalError
             ErrorMessage = "シリアル通信中にエラーが発生しました"
@@ -353,10 +353,9 @@ Public Class Communication
         If ComSequenceType = CommunicationSequenceType.Type0 Then
             'ACK/NAK受信
             If (CommonUtility.IsAck(bValue)) Then
-                ' ASCII ACK is 6 and NAK is 21.
-                ResponseStatus = 6
+                ResponseStatus = CommonDefine.ACK
             ElseIf (CommonUtility.IsNak(bValue)) Then
-                ResponseStatus = 21
+                ResponseStatus = CommonDefine.NAK
             End If
 
             '受信したデータ本体を保存
@@ -373,13 +372,13 @@ Public Class Communication
             If (CommonUtility.IsAck(bValue)) Then
                 ' ETX is checked below even in the ACK chunk, so ACK, data and ETX arriving
                 ' together complete in one event.
-                ResponseStatus = 6
+                ResponseStatus = CommonDefine.ACK
                 '受信したデータ本体を保存
                 ResponseData &= sValue
             Else
                 '-NAK-
                 If (CommonUtility.IsNak(bValue)) Then
-                    ResponseStatus = 21
+                    ResponseStatus = CommonDefine.NAK
                     '受信したデータ本体を保存
                     ResponseData &= sValue
                     '受信完了フラグ
@@ -388,7 +387,7 @@ Public Class Communication
                     Return
                 Else
                     ' Once ACK has been seen, later chunks are body data until ETX.
-                    If ResponseStatus = 6 Then
+                    If ResponseStatus = CommonDefine.ACK Then
                         '本体受信
                         ResponseData &= sValue
                     Else
