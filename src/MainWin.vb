@@ -633,7 +633,7 @@ Public Class MainWin
                 sc.ResultMemo = ResponseDataString
 
                 ' A log entry is written only when the Log entry is exactly "1".
-                If cc.GetProperty(ControlEntry.Log, Nothing).Equals("1") Then
+                If cc.GetProperty(ControlEntry.Log, Nothing).Equals(LogModeOn) Then
                     Dim lc As New LogContext
                     lc.AppendContext(RequestDataString)
                     lc.AppendContext(ResponseDataString)

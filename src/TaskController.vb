@@ -500,7 +500,7 @@ Public Class TaskController
 
                 ' The exchange is logged only when the Log entry is exactly "1", with the
                 ' request written before the response.
-                If cc.GetProperty(ControlEntry.Log).Equals("1") Then
+                If cc.GetProperty(ControlEntry.Log).Equals(CommonDefine.LogModeOn) Then
                     Dim logCtx As New LogContext()
                     logCtx.AppendContext(requestData)
                     logCtx.AppendContext(responseData)
@@ -885,7 +885,7 @@ Public Class TaskController
             responseData = CommonUtility.CreateDataText(com.ResponseData)
             Me.HRResult.Add(responseData)
 
-            If cc.GetProperty(ControlEntry.Log).Equals("1") Then
+            If cc.GetProperty(ControlEntry.Log).Equals(CommonDefine.LogModeOn) Then
                 Dim logCtx As New LogContext()
                 logCtx.AppendContext(requestData)
                 logCtx.AppendContext(responseData)
@@ -1097,7 +1097,7 @@ Public Class TaskController
             responseData = CommonUtility.CreateDataText(com.ResponseData)
             Me.RRResult.Add(responseData)
 
-            If cc.GetProperty(ControlEntry.Log).Equals("1") Then
+            If cc.GetProperty(ControlEntry.Log).Equals(CommonDefine.LogModeOn) Then
                 Dim logCtx As New LogContext()
                 logCtx.AppendContext(requestData)
                 logCtx.AppendContext(responseData)
