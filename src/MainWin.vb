@@ -22,7 +22,7 @@ Public Class MainWin
     End Class
 
     Private Delegate Function ControlFunctionDelegate(ByRef cc As CtrlContext, ByRef SystemCtx As SystemContext) As Boolean
-    Private Delegate Sub AddHistoryTextDelegate(a As String, b As String)
+    Private Delegate Sub AddHistoryTextDelegate(timestr As String, msg As String)
     Private Delegate Sub RefreshFormDelegate(sc As SystemContext)
 
     Private SyncLockObject As New Object
@@ -72,7 +72,7 @@ Public Class MainWin
 
 #Region " ComPort Relay Function "
 
-    Private Sub Form1_Load(sender As Object, e As EventArgs) Handles MyBase.Load
+    Private Sub MainWin_Load(sender As Object, e As EventArgs) Handles MyBase.Load
         Dim version As String = System.Reflection.Assembly.GetExecutingAssembly.GetName.Version.ToString
         logger.InfoFormat("Program Start[{0}] Version {1} ", System.Reflection.Assembly.GetExecutingAssembly.Location, version)
         Me.Text = ApplicationTitle & " [" & version & "]"
@@ -93,7 +93,7 @@ Public Class MainWin
         Me.WindowState = FormWindowState.Normal
     End Sub
 
-    Private Sub Form1_FormClosed(sender As Object, e As FormClosedEventArgs) Handles Me.FormClosed
+    Private Sub MainWin_FormClosed(sender As Object, e As FormClosedEventArgs) Handles Me.FormClosed
         StopFsWatcher()
 
         If SyncLockObject IsNot Nothing Then
@@ -125,7 +125,7 @@ Public Class MainWin
         End If
     End Sub
 
-    Private Sub ToolStripMenuItem1_Click(sender As Object, e As EventArgs) Handles itmQuit.Click
+    Private Sub itmQuit_Click(sender As Object, e As EventArgs) Handles itmQuit.Click
 
         If MsgBox("プログラムを終了してよろしいですか？", MsgBoxStyle.OkCancel, ApplicationTitle) = MsgBoxResult.Ok Then
             NotifyQuitUserRequest = True
