@@ -2,20 +2,19 @@ Public Class MainWinEU
     Inherits BTComRelayApp.PForm
 
     ''' <summary>
-    ''' Time-driven progress state for the bar. Despite the names, all three values are
-    ''' milliseconds. MaxSecond is the expected total, SpanSecond the tick interval, and
-    ''' CurrentSecond the time so far.
+    ''' Time-driven progress state for the bar. MaxMilliseconds is the expected total,
+    ''' SpanMilliseconds the tick interval, and CurrentMilliseconds the time so far.
     ''' </summary>
-    Private Class DeleteTimerState
-        Public Property MaxSecond As Integer = 5000 '*V103 * 無通信の場合予定表示時間
-        Public Property SpanSecond As Integer = 500 '*V103 * プログレスバー更新間隔(ms)
-        Public Property CurrentSecond As Integer = 0
+    Private Class ProgressTimerState
+        Public Property MaxMilliseconds As Integer = 5000 '*V103 * 無通信の場合予定表示時間
+        Public Property SpanMilliseconds As Integer = 500 '*V103 * プログレスバー更新間隔(ms)
+        Public Property CurrentMilliseconds As Integer = 0
         Public Sub New()
 
         End Sub
 
-        Public Sub New(ByVal MaxSec As Integer)
-            MaxSecond = MaxSec
+        Public Sub New(ByVal MaxMsec As Integer)
+            MaxMilliseconds = MaxMsec
         End Sub
 
     End Class
@@ -462,7 +461,7 @@ Public Class MainWinEU
         End With
     End Sub
 
-    Private Sub SetProgressIndicator(ByVal enabled As Boolean, Optional ByVal IndicatorMaxSecond As Integer = 0)
+    Private Sub SetProgressIndicator(ByVal enabled As Boolean, Optional ByVal IndicatorMaxMilliseconds As Integer = 0)
         If enabled Then
             SetPrgIndicatorPos()
             PrgIndicator.Visible = True
@@ -472,11 +471,11 @@ Public Class MainWinEU
             ProgressBar1.Visible = True
 
             '*V103 * プログレスバー更新タイマー
-            If (IndicatorMaxSecond > 0) Then
-                Dim tstate = New DeleteTimerState(IndicatorMaxSecond)
-                ' Due time 0 and period SpanSecond: the first tick is immediate, then one every
+            If (IndicatorMaxMilliseconds > 0) Then
+                Dim tstate = New ProgressTimerState(IndicatorMaxMilliseconds)
+                ' Due time 0 and period SpanMilliseconds: the first tick is immediate, then one every
                 ' 500 ms by default.
-                ProgressIndicatorTimer = New Threading.Timer(New Threading.TimerCallback(AddressOf DeleteDevice_Progress), tstate, 0, tstate.SpanSecond)
+                ProgressIndicatorTimer = New Threading.Timer(New Threading.TimerCallback(AddressOf ProgressIndicatorTimer_Tick), tstate, 0, tstate.SpanMilliseconds)
             End If
 
             PrgIndicator.Start()
@@ -847,17 +846,17 @@ Public Class MainWinEU
     End Sub
 
     '*V103 * プログレスバー更新
-    Private Sub DeleteDevice_Progress(ByVal state As Object)
-        Dim ProgressState As DeleteTimerState = DirectCast(state, DeleteTimerState)
+    Private Sub ProgressIndicatorTimer_Tick(ByVal state As Object)
+        Dim ProgressState As ProgressTimerState = DirectCast(state, ProgressTimerState)
 
-        ProgressState.CurrentSecond += state.SpanSecond
+        ProgressState.CurrentMilliseconds += ProgressState.SpanMilliseconds
 
-        logger.DebugFormat("Progress {0}/{1}", ProgressState.CurrentSecond, ProgressState.MaxSecond)
-        ' Timer values are milliseconds. For example, with MaxSecond 10000 and SpanSecond 500, the
-        ' fourth tick gives CurrentSecond 2000 and 20%. From the 20th tick on, the value would
+        logger.DebugFormat("Progress {0}/{1}", ProgressState.CurrentMilliseconds, ProgressState.MaxMilliseconds)
+        ' For example, with MaxMilliseconds 10000 and SpanMilliseconds 500, the
+        ' fourth tick gives CurrentMilliseconds 2000 and 20%. From the 20th tick on, the value would
         ' pass 95 and is held at 95, so the bar never looks finished before the task actually
         ' ends.
-        Dim PercentComplete As Integer = CInt(ProgressState.CurrentSecond / ProgressState.MaxSecond * 100)
+        Dim PercentComplete As Integer = CInt(ProgressState.CurrentMilliseconds / ProgressState.MaxMilliseconds * 100)
         ' The timer callback runs on a thread-pool thread, so the ProgressBar must be updated
         ' through Invoke.
         If Me.InvokeRequired Then
