@@ -218,15 +218,15 @@ Public Class DeviceContext
             Return 1
         End If
 
-        Dim ext1 As Boolean = IsNumeric(x)
-        Dim ext2 As Boolean = IsNumeric(y)
-        If Not ext1 AndAlso Not ext2 Then
+        Dim xIsNumeric As Boolean = IsNumeric(x)
+        Dim yIsNumeric As Boolean = IsNumeric(y)
+        If Not xIsNumeric AndAlso Not yIsNumeric Then
             Return 0
         End If
-        If Not ext1 Then
+        If Not xIsNumeric Then
             Return -1
         End If
-        If Not ext2 Then
+        If Not yIsNumeric Then
             Return 1
         End If
 

@@ -17,9 +17,7 @@ Public Class RecvContext
     Public Property ReceiveMessage As String
 
     Public Overrides Function GetContext() As Boolean
-        ' retval is set when a problem is found, and its negation is returned, so True means every
-        ' expected line was present.
-        Dim retval As Boolean = False
+        Dim hasError As Boolean = False
         Dim buff() As String = ShareRead()
 
         ' A missing RecvEnd or Error line marks the read as failed, but the remaining lines are
@@ -27,14 +25,14 @@ Public Class RecvContext
         If 0 < buff.Length AndAlso buff(0).StartsWith("RecvEnd") Then
             RecvEnd = CommonUtility.GetValue(buff(0))
         Else
-            retval = True
+            hasError = True
             logger.ErrorFormat("Entry RecvEnd doesn't exist in file[{0}].", ContextFilename)
         End If
 
         If 1 < buff.Length AndAlso buff(1).StartsWith("Error") Then
             DecodeErrorLine(buff(1))
         Else
-            retval = True
+            hasError = True
             logger.ErrorFormat("Entry Error doesn't exist in file[{0}].", ContextFilename)
         End If
 
@@ -43,7 +41,7 @@ Public Class RecvContext
         If 3 < buff.Length Then
             ReceiveMessage = buff(3)
         End If
-        Return Not retval
+        Return Not hasError
     End Function
 
     Public Overrides Function SetContext() As Boolean

@@ -27,7 +27,7 @@ Public Class SearchContext
     End Sub
 
     Public Overrides Function GetContext() As Boolean
-        Dim retval As Boolean = False
+        Dim hasError As Boolean = False
 
         Dim value As String
         Dim buff() As String
@@ -46,14 +46,14 @@ Public Class SearchContext
             If 0 < buff.Length AndAlso buff(0).StartsWith("SearchEnd") Then
                 Me.SearchEnd = CommonUtility.GetValue(buff(0))
             Else
-                retval = True
+                hasError = True
                 logger.ErrorFormat("Entry SearchEnd doesn't exist in file[{0}].", ContextFilename)
             End If
 
             If 1 < buff.Length AndAlso buff(1).StartsWith("Error") Then
                 DecodeErrorLine(buff(1))
             Else
-                retval = True
+                hasError = True
                 logger.ErrorFormat("Entry Error doesn't exist in file[{0}].", ContextFilename)
             End If
 
@@ -71,7 +71,7 @@ Public Class SearchContext
                 Else
                     ' A short line marks the read as failed but does not stop the remaining lines
                     ' from loading.
-                    retval = True
+                    hasError = True
                     logger.ErrorFormat("Device List doesn't have 3 fields.[{0}]", value)
                 End If
             Next
@@ -82,7 +82,7 @@ Public Class SearchContext
             Return False
         End Try
 
-        Return Not retval
+        Return Not hasError
     End Function
 
     Public Overrides Function SetContext() As Boolean
