@@ -267,7 +267,7 @@ Public Class Communication
                     ComSequenceType = CommunicationSequenceType.Type0
                 Case Else
                     ErrorCode = BTComRelayAppError.UndefinedCommand
-                    ErrorMessage = "要求コマンドのシーケンスタイプが決定できません。(" & (CmdHeaderStr) & ")"
+                    ErrorMessage = "要求コマンドのシーケンスタイプが決定できません。(" & CmdHeaderStr & ")"
                     Return False
             End Select
         Else
@@ -279,13 +279,13 @@ Public Class Communication
                     ComSequenceType = CommunicationSequenceType.Type1
                 Case Else
                     ErrorCode = BTComRelayAppError.UndefinedCommand
-                    ErrorMessage = "要求コマンドのシーケンスタイプが決定できません。(" & (RequestCommunicationSequenceType) & ")"
+                    ErrorMessage = "要求コマンドのシーケンスタイプが決定できません。(" & RequestCommunicationSequenceType & ")"
                     Return False
             End Select
         End If
 
         '定型応答データの設定
-        Dim sBin As Byte() = CommonUtility.CreateRawData((body) & sCs)
+        Dim sBin As Byte() = CommonUtility.CreateRawData(body & sCs)
         ' This is the text form of the frame, kept for callers and logging.
         RequestData = CommonUtility.SysEncoding.GetString(sBin)
         logger.DebugFormat("Send Start[{0}]", RequestData)

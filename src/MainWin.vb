@@ -151,7 +151,7 @@ Public Class MainWin
             End If
 
             Dim psi As New ProcessStartInfo
-            psi.FileName = ("BTComRelayAppTest.exe")
+            psi.FileName = "BTComRelayAppTest.exe"
             psi.WorkingDirectory = ApplicationDataPath
             psi.CreateNoWindow = True
             psi.WindowStyle = ProcessWindowStyle.Normal
@@ -332,8 +332,6 @@ Public Class MainWin
             ' worker thread, or set to Stopped or Idle by StopFsWatcher and StartFsWatcher.
             Dim df As ControlFunctionDelegate = FunctionMatrix(CurrentCommand, Status)
 
-            Dim msg As String = String.Empty
-
             SystemCtx.Command = CurrentCommand
             SystemCtx.Counter = CtrlCtx.GetProperty(CurrentCommand, Nothing)
             SystemCtx.QueueCount = TaskQueue.Count
@@ -365,7 +363,7 @@ Public Class MainWin
             ShowNotifyMessage(SystemCtx.ErrorText, ToolTipIcon.Error)
             StopFsWatcher()
         Finally
-            SystemCtx.QueueCount = (TaskQueue.Count)
+            SystemCtx.QueueCount = TaskQueue.Count
             SystemCtx.SetContext()
             logger.DebugFormat("Process Time {0}:{1}.{2,000}  Exec Time {3}:{4}.{5,000}",
                 SystemCtx.GetLap.Minutes, SystemCtx.GetLap.Seconds, SystemCtx.GetLap.Milliseconds,
@@ -547,7 +545,7 @@ Public Class MainWin
                 Return True
             End If
 
-            sc.ResultMemo = (String.Format("{0},{1},{2}", c.PortName, c.DeviceName, c.DeviceAddress))
+            sc.ResultMemo = String.Format("{0},{1},{2}", c.PortName, c.DeviceName, c.DeviceAddress)
 
             CtlCtx.SetNoError(sc)
             CtlCtx.SetContext()
@@ -627,7 +625,7 @@ Public Class MainWin
                 RequestDataString = CreateDataText(c.RequestData)
                 ResponseDataString = CreateDataText(c.ResponseData)
 
-                RcvCtx.ReceiveMessage = (ResponseDataString)
+                RcvCtx.ReceiveMessage = ResponseDataString
 
                 sc.RequestMemo = RequestDataString
                 sc.ResultMemo = ResponseDataString
@@ -867,7 +865,7 @@ Public Class MainWin
 
             End While
 
-            sc.ResultMemo = (String.Format("{0} {1} {2}", DeviceName, DeviceAddress.ToString, PortName))
+            sc.ResultMemo = String.Format("{0} {1} {2}", DeviceName, DeviceAddress.ToString, PortName)
 
             ' The device is added to device.txt only after a COM port is found, together with that
             ' port's name.
@@ -973,7 +971,7 @@ Public Class MainWin
 
     Private Sub btnShowFolder_Click(sender As Object, e As EventArgs) Handles btnShowFolder.Click
         Dim psi As New ProcessStartInfo
-        psi.FileName = ("explorer.exe")
+        psi.FileName = "explorer.exe"
         psi.Arguments = ApplicationDataPath
         psi.CreateNoWindow = True
         psi.WindowStyle = ProcessWindowStyle.Normal
@@ -982,7 +980,7 @@ Public Class MainWin
 
     Private Sub btnShowLog_Click(sender As Object, e As EventArgs) Handles btnShowLog.Click
         Dim psi As New ProcessStartInfo
-        psi.FileName = ("notepad.exe")
+        psi.FileName = "notepad.exe"
         psi.Arguments = New LogContext().ContextFilename
         psi.CreateNoWindow = True
         psi.WindowStyle = ProcessWindowStyle.Normal

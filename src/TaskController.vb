@@ -162,8 +162,6 @@ Public Class TaskController
             ' later command does.
             Dim func As ControlFunctionDelegate = FunctionMatrix(commandNo, Status)
 
-            Dim msg As String = String.Empty
-
             SystemCtx.Command = commandNo
             SystemCtx.Counter = CtrlCtx.GetProperty(commandNo)
             SystemCtx.QueueCount = TaskQueue.Count
@@ -812,8 +810,7 @@ Public Class TaskController
             Device.GetContext()
 
             'デバイス規定外状態チェックのため下に写経(20120710)
-            Dim BDA As InTheHand.Net.BluetoothAddress = Nothing
-            BDA = InTheHand.Net.BluetoothAddress.Parse(Device.DeviceAddress(targetDevice))
+            Dim BDA As InTheHand.Net.BluetoothAddress = InTheHand.Net.BluetoothAddress.Parse(Device.DeviceAddress(targetDevice))
 
             Dim BDI = New InTheHand.Net.Sockets.BluetoothDeviceInfo(BDA)
             logger.DebugFormat("BT Status Auth:{0} Connected:{1}", BDI.Authenticated, BDI.Connected)
@@ -1028,8 +1025,7 @@ Public Class TaskController
             Device.GetContext()
 
             'デバイス規定外状態チェックのため下に写経(20120710)
-            Dim BDA As InTheHand.Net.BluetoothAddress = Nothing
-            BDA = InTheHand.Net.BluetoothAddress.Parse(Device.DeviceAddress(targetDevice))
+            Dim BDA As InTheHand.Net.BluetoothAddress = InTheHand.Net.BluetoothAddress.Parse(Device.DeviceAddress(targetDevice))
 
             Dim BDI = New InTheHand.Net.Sockets.BluetoothDeviceInfo(BDA)
             logger.DebugFormat("BT Status Auth:{0} Connected:{1}", BDI.Authenticated, BDI.Connected)

@@ -142,8 +142,6 @@ Public Class UpdateCheck
         btnConfirm.Enabled = False
         btnCancel.Enabled = False
 
-        Dim tmpPath = Path.GetTempPath()
-
         ' イベントハンドラの登録
         AddHandler pWeb.DownloadFileCompleted, AddressOf DownloadFileCompleted
         AddHandler pWeb.DownloadProgressChanged, AddressOf DownloadProgressChanged
@@ -179,8 +177,6 @@ Public Class UpdateCheck
     Private Sub btnConfirm_Click_org(sender As Object, e As EventArgs)
         btnConfirm.Enabled = False
         btnCancel.Enabled = False
-
-        Dim tmpPath = Path.GetTempPath()
 
         ' イベントハンドラの登録
         AddHandler pWeb.DownloadFileCompleted, AddressOf DownloadFileCompleted
