@@ -413,14 +413,10 @@ Public Class MainWin
             Try
                 Using BC As New InTheHand.Net.Sockets.BluetoothClient
 
-                    ' A1
                     bdi = BC.DiscoverDevices(255, True, True, True)
                 End Using
 
-                '
-                ' B1
                 ' check : remembered device exist
-                '
                 Dim ExistFlag As Boolean = False
                 For Each dev As BluetoothDeviceInfo In bdi
                     ' A device whose name with colons removed equals its address string has no
@@ -435,18 +431,10 @@ Public Class MainWin
                     End If
                 Next
 
-                'RemeberedExistなし
-                '       >A5
-                'RemeberedExistあり
-                '       >B2
-
                 If ExistFlag = True Then
 
                     Thread.Sleep(WaitTimeWhenBDIRefresh)
 
-                    '
-                    ' B2
-                    '
                     For Each dev As BluetoothDeviceInfo In bdi
                         If Replace(dev.DeviceName, ":", "").Equals(dev.DeviceAddress.ToString) Then
                             logger.DebugFormat("{0} ===> Refresh", dev.DeviceName)
@@ -466,7 +454,6 @@ Public Class MainWin
                 Return True
             End Try
 
-            ' A5
             Dim ResultMemoStr As String = String.Empty
             ' Devices are numbered from 1 in discovery order. Pairing looks them up by that
             ' number, so the first device found is entry 1 and appears as "1,name,address".
@@ -739,7 +726,6 @@ Public Class MainWin
             DevCtx.GetContext()
             DevCtx.PairingEnd = cc.GetProperty(ControlEntry.PairingStart, Nothing)
 
-            ' A1
             Dim DeviceName As String = String.Empty
             Dim DeviceAddress As BluetoothAddress = Nothing
             Dim sctx As New SearchContext
@@ -754,7 +740,6 @@ Public Class MainWin
                 Return True
             End If
 
-            ' A2
             Dim setReturnValue As Boolean = False
             ' An exception from SetPin or PairRequest is only logged and counts as a failed call.
             Try
@@ -763,27 +748,20 @@ Public Class MainWin
                 logger.Debug(ex)
             End Try
             If setReturnValue = False Then
-                ' B
                 DevCtx.SetError(BTComRelayAppError.CannotPairingBluetoothDeviceSetPIN, "ペアリング時にエラーが発生しました", sc)
                 DevCtx.SetContext()
 
-                ' A3
                 Interlocked.Exchange(Me.Status, CommunicationStatus.Idle)
                 Return True
             End If
 
-            ' A4
             Dim PortName As String = String.Empty
             ' The loop makes at most two passes. On the first pass with no COM port found,
             ' WaitCount becomes 1 and pairing plus service enabling are repeated once. The second
             ' failure ends with CannotFindComPort.
             Dim WaitCount As Integer = 0
 
-            '
-            ' A5 - A11
-            '
             ' ペアリング処理開始
-            '
             While True
                 Dim bdi As BluetoothDeviceInfo = New BluetoothDeviceInfo(DeviceAddress)
                 logger.DebugFormat("ペアリング処理ループ 開始 Authenticated={0}", bdi.Authenticated)
@@ -799,15 +777,9 @@ Public Class MainWin
                         logger.Debug(ex)
                     End Try
                     If PairRetval = False Then
-                        '
-                        ' B
-                        '
                         DevCtx.SetError(BTComRelayAppError.CannotPairingBluetoothDevice, "ペアリング時にエラーが発生しました", sc)
                         DevCtx.SetContext()
 
-                        '
-                        ' A18
-                        '
                         Interlocked.Exchange(Me.Status, CommunicationStatus.Idle)
                         Return True
                     End If
@@ -821,9 +793,6 @@ Public Class MainWin
                 logger.Debug("SetServiceState() end")
 
 
-                '
-                ' A10
-                '
                 PortName = String.Empty
                 ' Each pass polls up to WaitCountWhenCOMPortSearchLoop times, sleeping
                 ' WaitTimeWhenCOMPortSearchLoop between tries.
@@ -840,21 +809,12 @@ Public Class MainWin
                     If WaitCount < 1 Then
                         logger.Debug("ペアリング処理再実行")
 
-                        '
-                        ' A12
-                        '
                         WaitCount += 1
-                        Continue While '          >A5へ
+                        Continue While
                     Else
-                        '
-                        ' B
-                        '
                         DevCtx.SetError(BTComRelayAppError.CannotFindComPort, "COMポートが検出できませんでした", sc)
                         DevCtx.SetContext()
 
-                        '
-                        ' A12
-                        '
                         Interlocked.Exchange(Me.Status, CommunicationStatus.Idle)
                         Return True
                     End If
