@@ -242,7 +242,7 @@ Public Class TaskController
     ''' </summary>
     Private Function EFunc_SearchDevice(ByRef cc As CtrlContext, ByRef sc As SystemContext, ByRef state As TaskArgument) As Boolean
         logger.Debug("EFunc_SearchDevice() Start")
-        Dim BeforeProcessed As Boolean = False
+        Dim processed As Boolean = False
         Try
             Interlocked.Exchange(Status, CommunicationStatus.SearchDevice)
 
@@ -331,13 +331,13 @@ Public Class TaskController
 
             Interlocked.Exchange(Status, CommunicationStatus.Idle)
 
-            BeforeProcessed = True
+            processed = True
 
         Finally
-            logger.DebugFormat("EFunc_SearchDevice() End({0})", BeforeProcessed)
+            logger.DebugFormat("EFunc_SearchDevice() End({0})", processed)
         End Try
 
-        Return BeforeProcessed
+        Return processed
 
     End Function
 
@@ -349,7 +349,7 @@ Public Class TaskController
     Private Function EFunc_Connect(ByRef cc As CtrlContext, ByRef sc As SystemContext, ByRef state As TaskArgument) As Boolean
         logger.Debug("EFunc_Connect() Start")
 
-        Dim BeforeProcessed As Boolean = False
+        Dim processed As Boolean = False
         Try
             Interlocked.Exchange(Status, CommunicationStatus.Connect)
 
@@ -397,7 +397,7 @@ Public Class TaskController
 
                 Interlocked.Exchange(Status, CommunicationStatus.InConnection)
 
-                BeforeProcessed = True
+                processed = True
             Else
                 conCtx.SetError(com.ErrorCode, com.ErrorMessage, New BaseContext() {sc})
                 conCtx.SetContext()
@@ -406,10 +406,10 @@ Public Class TaskController
                 Return True
             End If
         Finally
-            logger.DebugFormat("EFunc_Connect() End({0})", BeforeProcessed)
+            logger.DebugFormat("EFunc_Connect() End({0})", processed)
         End Try
 
-        Return BeforeProcessed
+        Return processed
 
     End Function
 
@@ -420,7 +420,7 @@ Public Class TaskController
     Private Function EFunc_Disconnect(ByRef cc As CtrlContext, ByRef sc As SystemContext, ByRef state As TaskArgument) As Boolean
         logger.Debug("EFunc_Disconnect() Start")
 
-        Dim BeforeProcessed As Boolean
+        Dim processed As Boolean
         Try
             Interlocked.Exchange(Status, CommunicationStatus.Disconnect)
 
@@ -435,12 +435,12 @@ Public Class TaskController
 
             Interlocked.Exchange(Status, CommunicationStatus.Idle)
 
-            BeforeProcessed = True
+            processed = True
 
         Finally
-            logger.DebugFormat("EFunc_Disconnect() End({0})", BeforeProcessed)
+            logger.DebugFormat("EFunc_Disconnect() End({0})", processed)
         End Try
-        Return BeforeProcessed
+        Return processed
     End Function
 
     ''' <summary>
@@ -451,7 +451,7 @@ Public Class TaskController
     ''' </summary>
     Private Function EFunc_Transmit(ByRef cc As CtrlContext, ByRef sc As SystemContext, ByRef state As TaskArgument) As Boolean
         logger.Debug("EFunc_Transmit() Start")
-        Dim BeforeProcessed As Boolean
+        Dim processed As Boolean
         Try
             Interlocked.Exchange(Status, CommunicationStatus.DataTransmit)
 
@@ -514,16 +514,16 @@ Public Class TaskController
             recvCtx.SetContext()
 
             Interlocked.Exchange(Status, CommunicationStatus.InConnection)
-            BeforeProcessed = True
+            processed = True
 
         Catch ex As Exception
             logger.Debug(ex)
             logger.Debug(ex.StackTrace)
         Finally
-            logger.DebugFormat("EFunc_Transmit() End({0})", BeforeProcessed)
+            logger.DebugFormat("EFunc_Transmit() End({0})", processed)
         End Try
 
-        Return BeforeProcessed
+        Return processed
 
     End Function
 
@@ -534,7 +534,7 @@ Public Class TaskController
     Private Function EFunc_DeleteDevice(ByRef cc As CtrlContext, ByRef SystemCtx As SystemContext, ByRef state As TaskArgument) As Boolean
         logger.Debug("EFunc_DeleteDevice() Start")
 
-        Dim BeforeProcessed As Boolean
+        Dim processed As Boolean
         Try
             logger.Debug("----- ctrl.txt(EFunc_DeleteDevice() Start) -----")
             logger.Debug(cc.LastLoadPlainText)
@@ -583,12 +583,12 @@ Public Class TaskController
 
             Device.SetNoError(New BaseContext() {SystemCtx})
             Device.SetContext()
-            BeforeProcessed = True
+            processed = True
         Finally
-            logger.DebugFormat("EFunc_DeleteDevice() End({0})", BeforeProcessed)
+            logger.DebugFormat("EFunc_DeleteDevice() End({0})", processed)
         End Try
 
-        Return BeforeProcessed
+        Return processed
 
     End Function
 
@@ -600,7 +600,7 @@ Public Class TaskController
     Private Function EFunc_PairingDevice(ByRef cc As CtrlContext, ByRef sc As SystemContext, ByRef state As TaskArgument) As Boolean
         logger.Debug("EFunc_PairingDevice() Start")
 
-        Dim BeforeProcessed As Boolean = False
+        Dim processed As Boolean = False
         Try
             Interlocked.Exchange(Status, CommunicationStatus.Pairing)
 
@@ -755,7 +755,7 @@ Public Class TaskController
             Device.SetContext()
 
             Interlocked.Exchange(Status, CommunicationStatus.Idle)
-            BeforeProcessed = True
+            processed = True
 
         Catch ex As Exception
             logger.ErrorFormat("Occur exception...")
@@ -763,10 +763,10 @@ Public Class TaskController
             Interlocked.Exchange(Status, CommunicationStatus.Idle)
             Return False
         Finally
-            logger.DebugFormat("EFunc_PairingDevice() End({0})", BeforeProcessed)
+            logger.DebugFormat("EFunc_PairingDevice() End({0})", processed)
         End Try
 
-        Return BeforeProcessed
+        Return processed
 
     End Function
 
@@ -779,7 +779,7 @@ Public Class TaskController
     Private Function EFunc_HRComm(ByRef cc As CtrlContext, ByRef sc As SystemContext, ByRef state As TaskArgument) As Boolean
         logger.Debug("EFunc_HRComm() Start")
 
-        Dim BeforeProcessed As Boolean = False
+        Dim processed As Boolean = False
 
         Dim com As Communication = Communication.GetInstance
         Me.HRResult.Clear()
@@ -972,7 +972,7 @@ Public Class TaskController
             End If
 
             Interlocked.Exchange(Status, CommunicationStatus.Idle)
-            BeforeProcessed = True
+            processed = True
 
         Catch ex As Exception
             logger.Debug(ex)
@@ -984,11 +984,11 @@ Public Class TaskController
             ' port open.
             com.Close()
             logger.DebugFormat("シリアルポートのクローズ完了")
-            logger.DebugFormat("EFunc_HRComm() End({0})", BeforeProcessed)
+            logger.DebugFormat("EFunc_HRComm() End({0})", processed)
 
         End Try
 
-        Return BeforeProcessed
+        Return processed
 
     End Function
 
@@ -998,7 +998,7 @@ Public Class TaskController
     Private Function EFunc_RRComm(ByRef cc As CtrlContext, ByRef sc As SystemContext, ByRef state As TaskArgument) As Boolean
         logger.Debug("EFunc_RRComm() Start")
 
-        Dim BeforeProcessed As Boolean = False
+        Dim processed As Boolean = False
 
         Dim com As Communication = Communication.GetInstance
         Me.RRResult.Clear()
@@ -1181,7 +1181,7 @@ Public Class TaskController
             End If
 
             Interlocked.Exchange(Status, CommunicationStatus.Idle)
-            BeforeProcessed = True
+            processed = True
 
         Catch ex As Exception
             logger.Debug(ex)
@@ -1193,11 +1193,11 @@ Public Class TaskController
             ' port open.
             com.Close()
             logger.DebugFormat("シリアルポートのクローズ完了")
-            logger.DebugFormat("EFunc_RRComm() End({0})", BeforeProcessed)
+            logger.DebugFormat("EFunc_RRComm() End({0})", processed)
 
         End Try
 
-        Return BeforeProcessed
+        Return processed
 
     End Function
 
