@@ -495,14 +495,14 @@ Public Class MainWinEU
     Private Sub SetPrgIndicatorPos()
         Dim basew As Integer = gridData.Width
         Dim baseh As Integer = gridData.Height
-        Dim meew As Integer = PrgIndicator.Width
-        Dim meeh As Integer = PrgIndicator.Height
+        Dim prgw As Integer = PrgIndicator.Width
+        Dim prgh As Integer = PrgIndicator.Height
 
         ' The indicator is a child of gridData, so these are grid-relative coordinates that centre
         ' it. With a 593×278 grid and a 79×79 indicator, Left is 296.5 − 39.5 = 257. Top is 139 −
         ' 39.5 = 99.5, and the Double-to-Integer conversion rounds that to 100.
-        PrgIndicator.Left = 0 + basew / 2 - meew / 2
-        PrgIndicator.Top = 0 + baseh / 2 - meeh / 2
+        PrgIndicator.Left = 0 + basew / 2 - prgw / 2
+        PrgIndicator.Top = 0 + baseh / 2 - prgh / 2
 
         ProgressBar1.Left = PrgIndicator.Left
         ' The bar sits directly under the spinning indicator.
