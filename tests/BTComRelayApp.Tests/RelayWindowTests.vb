@@ -43,7 +43,7 @@ Public Class RelayWindowTests
     End Function
 
     <Fact>
-    Public Sub J11_MonitoringStartsWithTheWindowAndStopsAndStartsFromTheTrayMenu()
+    Public Sub MonitoringStartsWithTheWindowAndStopsAndStartsFromTheTrayMenu()
         Menu("itmStop").PerformClick()
         Assert.Equal("停止中", Menu("itmStatus").Text)
         WriteData("ctrl.txt", "SearchStart=1")
@@ -77,7 +77,7 @@ Public Class RelayWindowTests
     End Sub
 
     <Fact>
-    Public Sub J12_SearchStartWritesEveryDeviceInRangeToSearchTxt()
+    Public Sub SearchStartWritesEveryDeviceInRangeToSearchTxt()
         Dim search As String = Raise("search.txt", "SearchEnd=1", "SearchStart=1")
         Assert.StartsWith("SearchEnd=1" & vbCrLf & "Error=0," & vbCrLf & vbCrLf, search)
         Assert.Contains("1,ABC12345,001122334455" & vbCrLf, search)
@@ -87,7 +87,7 @@ Public Class RelayWindowTests
     End Sub
 
     <Fact>
-    Public Sub J13_PairingStartPairsTheSearchedDeviceAndAWrongPinLeavesItsError()
+    Public Sub PairingStartPairsTheSearchedDeviceAndAWrongPinLeavesItsError()
         WriteData("search.txt", "SearchEnd=1", "Error=0,", "", "1,ABC12346,001122334466")
         Assert.Contains("Error=107,", Raise("device.txt", "PairingEnd=1", "PairingDevice=1", "PairingPIN=9999", "PairingStart=1"))
         Assert.Contains("001122334466,ABC12346,1234,0,", RadioState())
@@ -99,21 +99,21 @@ Public Class RelayWindowTests
     End Sub
 
     <Fact>
-    Public Sub J14_DeleteStartUnpairsTheDeviceAndDropsItFromDeviceTxt()
+    Public Sub DeleteStartUnpairsTheDeviceAndDropsItFromDeviceTxt()
         Dim devices As String = Raise("device.txt", "DeleteEnd=1", "DeleteDevice=1", "DeleteStart=1")
         Assert.Equal("DeleteEnd=1" & vbCrLf & "Error=0," & vbCrLf & vbCrLf, devices)
         Assert.Contains("001122334455,ABC12345,1234,0,", RadioState())
     End Sub
 
     <Fact>
-    Public Sub J15_ConnectStartRunsUpToOpeningThePortAndDisconnectWithoutALinkDoesNothing()
+    Public Sub ConnectStartRunsUpToOpeningThePortAndDisconnectWithoutALinkDoesNothing()
         Assert.Contains("Error=203,", Raise("connect.txt", "ConnectEnd=1", "ConnectDevice=1", "ConnectStart=1"))
         Assert.StartsWith("Command=5" & vbCrLf & "Error=0,", Raise("system.txt", "Command=5", "ConnectDevice=1", "ConnectStart=1", "DisconnectStart=1"))
         Assert.DoesNotContain("DisconnectEnd", ReadData("connect.txt"))
     End Sub
 
     <Fact>
-    Public Sub J16_SendStartWithoutAConnectionIsASequenceError()
+    Public Sub SendStartWithoutAConnectionIsASequenceError()
         WriteData("send.txt", "HR0")
         Dim system As String = Raise("system.txt", "Command=6", "SendStart=1", "RecvType=1", "Log=1")
         Pump(Function() ReadData("system.txt").Contains("Error=2,"))
@@ -122,7 +122,7 @@ Public Class RelayWindowTests
     End Sub
 
     <Fact>
-    Public Sub J17_ClosingHidesToTheTrayProgramQuitAsksFirstAndTheButtonsStartTheirPrograms()
+    Public Sub ClosingHidesToTheTrayProgramQuitAsksFirstAndTheButtonsStartTheirPrograms()
         Window.Close()
         Assert.False(Window.IsDisposed)
         Assert.StartsWith("終了する場合は", CType(Member(Window, "NotifyIcon1"), NotifyIcon).BalloonTipText)

@@ -31,7 +31,7 @@ Public Class StandardWindowTests
     End Sub
 
     <Fact>
-    Public Sub J1_StartListsDevicesWithNotesAndLastSaveDate()
+    Public Sub StartListsDevicesWithNotesAndLastSaveDate()
         IO.File.WriteAllText(IO.Path.Combine(DataPath, "deviceinfo.xml"), "<DocumentElement><devices><name>ABC12345</name><tekiyo>病棟A</tekiyo>" &
                              "<exec_date>2026/12/01 10:00:00</exec_date><biko>3階</biko><macaddress>001122334455</macaddress></devices></DocumentElement>")
         Start()
@@ -74,7 +74,7 @@ Public Class StandardWindowTests
     End Function
 
     <Fact>
-    Public Sub J2_AddDevicePairsItGivesItAPortAndKeepsItsNotes()
+    Public Sub AddDevicePairsItGivesItAPortAndKeepsItsNotes()
         ' The device's PIN is the setting DevicePairingPin of the tests' App.config, with its leading zero.
         Start()
         Dim listed As New List(Of String)
@@ -93,7 +93,7 @@ Public Class StandardWindowTests
     End Sub
 
     <Fact>
-    Public Sub J2_ANameUnlikeAMeasuringDeviceAsksFirstAndCancelRegistersNothing()
+    Public Sub ANameUnlikeAMeasuringDeviceAsksFirstAndCancelRegistersNothing()
         Start()
         RegisterFromSearch("Phone", New List(Of String))
         Dim asked As Text.StringBuilder = Answer(proceed:=False)
@@ -111,7 +111,7 @@ Public Class StandardWindowTests
     End Sub
 
     <Fact>
-    Public Sub J3_EditNotesByButtonOrDoubleClickSavesThem()
+    Public Sub EditNotesByButtonOrDoubleClickSavesThem()
         Start()
         Cells(DeviceGrid).Rows(0).Selected = True
         EnterNotes("病棟C", "2階")
@@ -142,7 +142,7 @@ Public Class StandardWindowTests
     End Sub
 
     <Fact>
-    Public Sub J4_RemoveDeviceUnpairsItAndDropsItFromTheList()
+    Public Sub RemoveDeviceUnpairsItAndDropsItFromTheList()
         WriteData("device.txt", "PairingEnd=", "Error=0,", "", "1,COM3,ABC12345,001122334455", "2,COM5,Broken,0011")
         Start()
         ' A device whose address cannot be read fails to be removed, and the next removal still runs.
@@ -191,13 +191,13 @@ Public Class StandardWindowTests
     End Function
 
     <Fact>
-    Public Sub J5_ScheduledDownloadRunsUpToTheSerialPortAndReportsTheDeviceError()
+    Public Sub ScheduledDownloadRunsUpToTheSerialPortAndReportsTheDeviceError()
         Assert.StartsWith("デバイス通信中にエラーが発生しました。", Download("btnDownload"))
         Assert.Equal(0, Cells(DataGrid).RowCount)
     End Sub
 
     <Fact>
-    Public Sub J6_ResidualUrineDownloadRunsUpToTheSerialPortAndReportsTheDeviceError()
+    Public Sub ResidualUrineDownloadRunsUpToTheSerialPortAndReportsTheDeviceError()
         Assert.StartsWith("デバイス通信中にエラーが発生しました。", Download("btnDownload2"))
     End Sub
 
@@ -214,7 +214,7 @@ Public Class StandardWindowTests
     End Sub
 
     <Fact>
-    Public Sub J7_SaveWritesTheShownDataAsCsvWithEmptyMinutesAndStampsTheDevice()
+    Public Sub SaveWritesTheShownDataAsCsvWithEmptyMinutesAndStampsTheDevice()
         ShowScheduledData()
         Assert.Equal({"26/12/01 08:00:00,45,1,", "26/12/01 08:03:00,120,,2"}, GridRows(DataGrid))
         Dim csv As String = IO.Path.Combine(WorkPath, "hr.csv")
@@ -249,7 +249,7 @@ Public Class StandardWindowTests
     End Sub
 
     <Fact>
-    Public Sub J8_ClearEmptiesTheDataAndFreesTheDeviceList()
+    Public Sub ClearEmptiesTheDataAndFreesTheDeviceList()
         ShowScheduledData()
         Assert.False(Find(Of Button)(Window, "btnAddDevice").Enabled)
         Click(Window, "btnClearData")
@@ -259,7 +259,7 @@ Public Class StandardWindowTests
     End Sub
 
     <Fact>
-    Public Sub J9_QuitAsksFirstOnlyWhileTheWindowIsBusy()
+    Public Sub QuitAsksFirstOnlyWhileTheWindowIsBusy()
         Start()
         CallMember(Window, "set_ScreenStatus", MainWinEUScreenStatus.DeviceDownloading)
         Dim asked As Text.StringBuilder = Answer(proceed:=False)
@@ -273,7 +273,7 @@ Public Class StandardWindowTests
     End Sub
 
     <Fact>
-    Public Sub J10_ANewerVersionOnTheUpdateServerOpensTheUpdateDialogAfterStartWithOrWithoutAChangeLog()
+    Public Sub ANewerVersionOnTheUpdateServerOpensTheUpdateDialogAfterStartWithOrWithoutAChangeLog()
         For Each changelog In {True, False}
             SetSetting("_UpdateCheckFileUrl", UpdateXml("9.9.9.9", changelog))
             Using updating As New MainWinEU()
@@ -291,13 +291,13 @@ Public Class StandardWindowTests
     End Sub
 
     <Fact>
-    Public Sub J19_AClickOnTheDeviceTitleOpensThePrinters()
+    Public Sub AClickOnTheDeviceTitleOpensThePrinters()
         Start()
         Assert.Equal({"CONTROL.EXE printers"}, Started("CONTROL.EXE", Sub() CallMember(Find(Of Label)(Window, "lblTitleDevice"), "OnClick", EventArgs.Empty)))
     End Sub
 
     <Fact>
-    Public Sub J2_APairingThatFailsReportsTheRegistrationError()
+    Public Sub APairingThatFailsReportsTheRegistrationError()
         Radio("001122334455,ABC12345,1234,1,COM3", "001122334466,ABC12346,0000,0,")
         Start()
         RegisterFromSearch("ABC12346", New List(Of String))

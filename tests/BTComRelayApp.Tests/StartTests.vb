@@ -71,7 +71,7 @@ Public Class StartTests
     End Function
 
     <Fact>
-    Public Sub J18_UpdateModeOpensTheUpdateDialogOnANewerVersionAndTheStandardWindowOtherwise()
+    Public Sub UpdateModeOpensTheUpdateDialogOnANewerVersionAndTheStandardWindowOtherwise()
         Dim newer As String = RunUpdateMode("9.9.9.9", "バージョン比較 XML:9.9.9.9")
         Assert.DoesNotContain("MainWin_Load() start", newer)
 
