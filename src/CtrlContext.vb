@@ -38,11 +38,11 @@ Public Class CtrlContext
             lines = Me.ShareRead
         Catch ex As FileNotFoundException
             ErrorCode = BTComRelayAppError.CtrlFileNotFound
-            ErrorText = String.Format("ctrl.txtが見つかりません")
+            ErrorText = "ctrl.txtが見つかりません"
             Return False
         Catch ex As Exception
             ErrorCode = BTComRelayAppError.FatalError
-            ErrorText = String.Format("ctrl.txtの読込みに失敗しました")
+            ErrorText = "ctrl.txtの読込みに失敗しました"
             Return False
         End Try
         Return GetContextP(lines)
@@ -65,8 +65,8 @@ Public Class CtrlContext
             ' Lines without "=" or starting with "=" are skipped. Only the first "=" splits,
             ' so a value may contain "=".
             If (i > 0) Then
-                Dim k As [String] = Trim(UCase(line.Substring(0, i)))
-                Dim v As [String] = Trim(line.Substring(i + 1))
+                Dim k As String = Trim(UCase(line.Substring(0, i)))
+                Dim v As String = Trim(line.Substring(i + 1))
                 ' Names that are not ControlEntry members are ignored.
                 If ControlEntryDic.ContainsValue(k) Then
                     ' A repeated entry fails the whole load, leaving PropertyList cleared and
@@ -150,8 +150,8 @@ Public Class CtrlContext
     End Sub
 
     Public Function IsChanged(ByVal entry As ControlEntry) As Boolean
-        Dim current As [String] = Me.GetProperty(entry)
-        Dim prev As [String] = Me.GetProperty(entry, PrevPropertyList)
+        Dim current As String = Me.GetProperty(entry)
+        Dim prev As String = Me.GetProperty(entry, PrevPropertyList)
         ' Ordinal, case-sensitive comparison: "on" and "ON" count as a change.
         Return Not (current.Equals(prev))
     End Function
@@ -206,7 +206,7 @@ Public Class CtrlContext
     ''' Integer.MaxValue throw OverflowException.
     ''' </summary>
     Public Sub Increment(ByVal entry As ControlEntry)
-        Dim current As [String] = Me.GetProperty(entry)
+        Dim current As String = Me.GetProperty(entry)
         Dim newValue As Integer
         If IsNumeric(current) Then
             newValue = CType(current, Integer) + 1

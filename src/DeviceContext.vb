@@ -13,7 +13,7 @@ Public Class DeviceContext
     Property PairingEnd As String
         Set(value As String)
             _PairingEnd = value
-            _DeleteEnd = [String].Empty
+            _DeleteEnd = String.Empty
         End Set
         Get
             Return _PairingEnd
@@ -24,7 +24,7 @@ Public Class DeviceContext
     Property DeleteEnd As String
         Set(value As String)
             _DeleteEnd = value
-            _PairingEnd = [String].Empty
+            _PairingEnd = String.Empty
         End Set
         Get
             Return _DeleteEnd
@@ -94,7 +94,7 @@ Public Class DeviceContext
             'PASS
         Catch ex As Exception
             ErrorCode = BTComRelayAppError.FatalError
-            ErrorText = String.Format("device.txtの読込みに失敗しました")
+            ErrorText = "device.txtの読込みに失敗しました"
             Return False
         End Try
 

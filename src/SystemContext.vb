@@ -71,8 +71,8 @@ Public Class SystemContext
         EndTime = Nothing
         Command = 0
         Counter = String.Empty
-        RequestMemo = [String].Empty
-        ResultMemo = [String].Empty
+        RequestMemo = String.Empty
+        ResultMemo = String.Empty
         QueueCount = 0
     End Sub
 
@@ -113,12 +113,12 @@ Public Class SystemContext
         ' braces are literal. The memo follows on a new line only when AppendMemo is set and
         ' the memo is non-empty.
         Return String.Format("({0}){1}{{{2}}}{3}", CType(Me.Command, Integer), Me.Command, Me.Counter,
-                             If(([String].IsNullOrEmpty(Me.RequestMemo)) Or (Not AppendMemo), [String].Empty, Environment.NewLine + Me.RequestMemo))
+                             If((String.IsNullOrEmpty(Me.RequestMemo)) Or (Not AppendMemo), String.Empty, Environment.NewLine + Me.RequestMemo))
     End Function
 
     Public Function FormatResult(Optional ByVal AppendMemo As Boolean = False) As String
         Return String.Format("({0}:{1}){2}{3}", CType(Me.ErrorCode, Integer), Me.ErrorCode, Me.ErrorText,
-                             If(([String].IsNullOrEmpty(Me.ResultMemo)) Or (Not AppendMemo), [String].Empty, Environment.NewLine + Me.ResultMemo))
+                             If((String.IsNullOrEmpty(Me.ResultMemo)) Or (Not AppendMemo), String.Empty, Environment.NewLine + Me.ResultMemo))
     End Function
 
     ''' <summary>
