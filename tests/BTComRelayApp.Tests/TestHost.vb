@@ -65,9 +65,16 @@ Public Module TestHost
         File.WriteAllText(Path.Combine(DataPath, name), String.Join(vbCrLf, lines) & vbCrLf, SysEncoding)
     End Sub
 
+    ''' <summary>
+    ''' Reads sharing read and write, as the program's own reads do: a poll that holds the file shared
+    ''' for reading only makes the program's write of it fail far more often under Mono.
+    ''' </summary>
     Public Function ReadData(name As String) As String
         Dim file As String = Path.Combine(DataPath, name)
-        Return If(IO.File.Exists(file), IO.File.ReadAllText(file, SysEncoding), "")
+        If Not IO.File.Exists(file) Then Return ""
+        Using reader As New StreamReader(New FileStream(file, FileMode.Open, FileAccess.Read, FileShare.ReadWrite), SysEncoding)
+            Return reader.ReadToEnd()
+        End Using
     End Function
 
     ''' <summary>
